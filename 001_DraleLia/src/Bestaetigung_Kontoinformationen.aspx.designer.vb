@@ -1,0 +1,60 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class Bestaetigung_Kontoinformationen
+
+    '''<summary>
+    '''Head1-Steuerelement.
+    '''</summary>
+    '''<remarks>
+    '''Automatisch generiertes Feld.
+    '''Zum Ändern Feldeigenschaftsdeklaration aus der Designdatei in die Code-Behind-Datei verschieben.
+    '''</remarks>
+    Protected WithEvents Head1 As Global.System.Web.UI.HtmlControls.HtmlHead
+
+    '''<summary>
+    '''form1-Steuerelement.
+    '''</summary>
+    '''<remarks>
+    '''Automatisch generiertes Feld.
+    '''Zum Ändern Feldeigenschaftsdeklaration aus der Designdatei in die Code-Behind-Datei verschieben.
+    '''</remarks>
+    Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+
+    '''<summary>
+    '''ScriptManager1-Steuerelement.
+    '''</summary>
+    '''<remarks>
+    '''Automatisch generiertes Feld.
+    '''Zum Ändern Feldeigenschaftsdeklaration aus der Designdatei in die Code-Behind-Datei verschieben.
+    '''</remarks>
+    Protected WithEvents ScriptManager1 As Global.Telerik.Web.UI.RadScriptManager
+
+    '''<summary>
+    '''Header1-Steuerelement.
+    '''</summary>
+    '''<remarks>
+    '''Automatisch generiertes Feld.
+    '''Zum Ändern Feldeigenschaftsdeklaration aus der Designdatei in die Code-Behind-Datei verschieben.
+    '''</remarks>
+    Protected WithEvents Header1 As Global.DraleLia.Header1
+
+    '''<summary>
+    '''Menu1-Steuerelement.
+    '''</summary>
+    '''<remarks>
+    '''Automatisch generiertes Feld.
+    '''Zum Ändern Feldeigenschaftsdeklaration aus der Designdatei in die Code-Behind-Datei verschieben.
+    '''</remarks>
+    Protected WithEvents Menu1 As Global.DraleLia.Menu1
+
+    '''<summary>
+    '''Footer1-Steuerelement.
+    '''</summary>
+    '''<remarks>
+    '''Automatisch generiertes Feld.
+    '''Zum Ändern Feldeigenschaftsdeklaration aus der Designdatei in die Code-Behind-Datei verschieben.
+    '''</remarks>
+    Protected WithEvents Footer1 As Global.DraleLia.Footer
+End Class

@@ -1,0 +1,44 @@
+Imports RTE
+Imports System.IO
+
+Partial Class OptionTextEditor
+    Inherits System.Web.UI.Page
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        '/////////////////////////////////////
+        'Datum: 20.01.2014
+        'Bemerkung:
+        'Anzeigen der Standardtexte in der Menüzeile und Externen Textdateien für die 
+        '/////////////////////////////////////
+
+        If Page.IsPostBack = False Then
+            Dim studiim As New clsDatahandling
+            Dim Studie As String
+
+            Studie = studiim.Get_Option(8)
+
+            ' Write information to 8.rtf.
+            FileOpen(1, Server.MapPath("~/temp") + "\8.rtf", OpenMode.Output)
+            WriteLine(1, Studie) ' Write string.
+            FileClose(1)
+
+            Using writer As New StreamWriter(Server.MapPath("~/temp") + "\8.rtf")
+                writer.Write(Studie)
+                writer.Flush()
+                writer.Close()
+            End Using
+
+            Editor1.LoadRTF(Server.MapPath("~/temp") + "\8.rtf")
+        End If
+    End Sub
+
+    Private Sub Editor1_SaveButtonClick(sender As Object, e As EventArgs) Handles Editor1.SaveButtonClick
+
+        Dim objRTF As New RTE.Convertor.RTF.HTML2RTF(Editor1.Text)
+
+        Dim datahandling As New clsDatahandling
+
+        datahandling.UpdateTable("Optionen", "Inhalt", objRTF.RTF.ToString, True, "optionnr", 8)
+    End Sub
+
+End Class

@@ -1,0 +1,13 @@
+Public Class Report_Definition
+    Inherits System.Web.UI.Page
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+
+    End Sub
+
+    Protected Sub btnUppload_Click(sender As Object, e As EventArgs) Handles btnUppload.Click
+        Dim File As String
+        File = System.IO.Path.GetFileName(FileUpload1.FileName)
+        FileUpload1.SaveAs(Server.MapPath("~/Reporting/") & File)
+    End Sub
+End Class

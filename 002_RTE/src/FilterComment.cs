@@ -1,0 +1,10 @@
+namespace RTE
+{
+	internal class FilterComment : FilterNode
+	{
+		public FilterComment(string code)
+		{
+			RawCode = code;
+		}
+	}
+}
