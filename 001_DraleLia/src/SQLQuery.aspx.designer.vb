@@ -74,5 +74,5 @@ Partial Public Class SQLQuery
     '''Automatisch generiertes Designfeld.
     '''Zum Modifizieren die Deklaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents Footer1 As Global.Footer
+    Protected WithEvents Footer1 As Global.DraleLia.Footer
 End Class

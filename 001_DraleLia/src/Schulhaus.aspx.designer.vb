@@ -56,7 +56,7 @@ Partial Public Class Schulhaus
     '''Automatisch generiertes Designfeld.
     '''Zum Modifizieren die Deklaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents Header1 As Global.Header
+    Protected WithEvents Header1 As Global.DraleLia.Header
 
     '''<summary>
     '''Menu1 Steuerelement.
@@ -65,7 +65,7 @@ Partial Public Class Schulhaus
     '''Automatisch generiertes Designfeld.
     '''Zum Modifizieren die Deklaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents Menu1 As Global.Menu1
+    Protected WithEvents Menu1 As Global.DraleLia.Menu1
 
     '''<summary>
     '''RadGrid1 Steuerelement.
@@ -83,7 +83,7 @@ Partial Public Class Schulhaus
     '''Automatisch generiertes Designfeld.
     '''Zum Modifizieren die Deklaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents Footer1 As Global.Footer
+    Protected WithEvents Footer1 As Global.DraleLia.Footer
 
     '''<summary>
     '''SqlDataSource1 Steuerelement.

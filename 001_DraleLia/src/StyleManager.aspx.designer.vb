@@ -65,7 +65,7 @@ Partial Public Class StyleManager
     '''Automatisch generiertes Designfeld.
     '''Zum Modifizieren die Deklaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents Header1 As Global.Header1
+    Protected WithEvents Header1 As Global.DraleLia.Header1
 
     '''<summary>
     '''Menu1 Steuerelement.
@@ -74,7 +74,7 @@ Partial Public Class StyleManager
     '''Automatisch generiertes Designfeld.
     '''Zum Modifizieren die Deklaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents Menu1 As Global.Menu1
+    Protected WithEvents Menu1 As Global.DraleLia.Menu1
 
     '''<summary>
     '''RadComboBox1 Steuerelement.
@@ -110,5 +110,5 @@ Partial Public Class StyleManager
     '''Automatisch generiertes Designfeld.
     '''Zum Modifizieren die Deklaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents Footer1 As Global.Footer
+    Protected WithEvents Footer1 As Global.DraleLia.Footer
 End Class

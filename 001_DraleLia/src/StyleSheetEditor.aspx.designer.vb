@@ -38,7 +38,7 @@ Partial Public Class StyleSheetEditor
     '''Automatisch generiertes Designfeld.
     '''Zum Modifizieren die Deklaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents Header1 As Global.Header1
+    Protected WithEvents Header1 As Global.DraleLia.Header1
 
     '''<summary>
     '''Menu1 Steuerelement.
@@ -47,7 +47,7 @@ Partial Public Class StyleSheetEditor
     '''Automatisch generiertes Designfeld.
     '''Zum Modifizieren die Deklaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents Menu1 As Global.Menu1
+    Protected WithEvents Menu1 As Global.DraleLia.Menu1
 
     '''<summary>
     '''Editor1 Steuerelement.
@@ -65,5 +65,5 @@ Partial Public Class StyleSheetEditor
     '''Automatisch generiertes Designfeld.
     '''Zum Modifizieren die Deklaration aus der Designerdatei in eine Code-Behind-Datei verschieben.
     '''</remarks>
-    Protected WithEvents Footer1 As Global.Footer
+    Protected WithEvents Footer1 As Global.DraleLia.Footer
 End Class
