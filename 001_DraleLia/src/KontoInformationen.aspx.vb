@@ -27,7 +27,7 @@ Public Class KontoInformationen
 
         End If
     End Sub
-    Public Function Check_Userid(ByVal source As Object, ByVal args As ServerValidateEventArgs)
+    Public Function Check_Userid(ByVal source As Object, ByVal args As ServerValidateEventArgs) Handles CV1.ServerValidate
 
         Dim dh As New clsDatahandling
 
@@ -65,7 +65,7 @@ Public Class KontoInformationen
                 dh.UpdateTable("Web_User", "Passwort", txtPasswort.Text, True, "eintragnr", CInt(Session("Userid")))
                 dh.UpdateTable("Web_User", "EMail", txtEMail.Text, True, "eintragnr", CInt(Session("Userid")))
 
-                dh.UpdateTable("Web_User", "Mutiert_am", CStr(Now()), False, "eintragnr", CInt(Session("Userid")))
+                dh.UpdateTable("Web_User", "Mutiert_am", CStr(Now()), True, "eintragnr", CInt(Session("Userid")))
 
                 dh.UpdateTable("Web_User", "Mutierer", CStr(Session("Userid")), False, "Eintragnr", CInt(Session("Userid")))
 

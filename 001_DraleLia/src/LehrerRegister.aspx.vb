@@ -38,7 +38,7 @@ Public Class LehrerRegister
         cp.UpdateTable("Web_User", "EMail", Me.txtEMail.Text, True, "Eintragnr", lng)
         'Hier die Mail lesen
         Dim ds As New DataSet
-        ds = cp.Get_Tabledata("Select * from Web_MailTexte where nreintrag=1", False)
+        ds = cp.Get_Tabledata("Select * from Web_MailTexte where nreintrag=1", False, True)
         Dim strMailText As String = ds.Tables(0).Rows(0).Item("Inhalt")
         strMailText = strMailText.Replace("[Weblink]", WebConfigurationManager.AppSettings("WebSite"))
         strMailText = strMailText.Replace("[RegisterLink]", WebConfigurationManager.AppSettings("WebSite") & "/user/RegisterBestaetigung.aspx?fnkt=Aktivierung&Code=" & strVerifystring)
@@ -47,10 +47,10 @@ Public Class LehrerRegister
         Response.Redirect("~/user/registerbestaetigung.aspx?fnkt=Bestaetigung")
     End Sub
 
-    Function Check_Userid(ByVal source As Object, ByVal args As ServerValidateEventArgs)
+    Function Check_Userid(ByVal source As Object, ByVal args As ServerValidateEventArgs) Handles CV1.ServerValidate
         Dim cp As New clsDatahandling
         Dim ds As New DataSet
-        ds = cp.Get_Tabledata("Select * from web_user where Username='" & Me.txtUserName.Text.Replace("'", "''") & "'", False)
+        ds = cp.Get_Tabledata("Select * from web_user where Username='" & Me.txtUserName.Text.Replace("'", "''") & "'", False, True)
         If ds.Tables(0).Rows.Count > 0 Then
             args.IsValid = False
         Else

@@ -19,6 +19,7 @@ Public Class NewPasswordBestaetigung
             lblErrorMessage.Text = "Benutzer unbekannt, Kombination Benutzer/Passwort ungültig oder Benutzerprofil noch nicht aktiviert."
         Else
             Session.Item("LogedIn") = "True"
+            Session.Item("UserID") = i
             Session.Item("username") = txtBenutzername.Text
             Typ = New DataTable()
             Typ = myDatahandling.Get_UserUsertype(i)
@@ -35,10 +36,10 @@ Public Class NewPasswordBestaetigung
             If (Typ.Rows(0).Item("Firmanr") > 0) Then
                 Session.Item("Firmanr") = Typ.Rows(0).Item("Firmanr")
                 Session.Item("Menuhandler") = 2
-                Response.Redirect("~/firmen/firmendaten.aspx")
+                Response.Redirect("~/firmen/firmendaten1.aspx")
             End If
             If (Typ.Rows(0).Item("Lehrernr") > 0) Then
-                Session.Item("Leherer") = Typ.Rows(0).Item("Lehrernr")
+                Session.Item("Lehrer") = Typ.Rows(0).Item("Lehrernr")
                 Session.Item("Menuhandler") = 3
             End If
 
