@@ -194,7 +194,7 @@ Public Class Firmendaten
         Return sb.ToString()
     End Function
 
-    Public Function Check_Userid(source As Object, args As ServerValidateEventArgs) As Object
+    Public Function Check_Userid(source As Object, args As ServerValidateEventArgs) As Object Handles CV1.ServerValidate
         Dim myDataHandler As New clsDatahandling
         Dim ds As New DataSet
         ds = myDataHandler.Get_Tabledata("Select * from web_user where Username='" & txtUsername.Text.Replace("'", "''") & "'", False, True)
