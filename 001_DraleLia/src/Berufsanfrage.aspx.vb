@@ -20,6 +20,7 @@ Partial Public Class Berufsanfrage
         Dim Mailbetreff As String
         If dsi.Tables(0).Rows.Count > 0 Then
             RadWindowManager1.RadAlert("Die erfasste Berufsbezeichnung ist bereits vorhanden. Bitte eingaben überprüfen", 330, 100, "Bestätigung", "alertCallBackFn", "~/Bilder/info.png")
+            Exit Sub
         End If
 
         'Mailtexte auslesen

@@ -1,0 +1,28 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DraleLia.Berufsanfrage1" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server">
+  <title>Lehrstellenparcours</title>
+  <link rel="stylesheet" href="~/styles/site.css" runat="server" />
+</head>
+<body>
+<form id="form1" runat="server">
+  <telerik:RadScriptManager ID="ScriptManager1" runat="server" />
+  <script type="text/javascript">
+    function alertCallBackFn(arg) { }
+    function alertCallBackFnError(arg) { }
+  </script>
+  <uc:Header1 ID="Header1" runat="server" />
+  <uc:Menu1 ID="Menu1" runat="server" />
+  <div class="content">
+    <h2>Neuen Beruf anfragen</h2>
+    <p>Berufsbezeichnung<br /><telerik:RadTextBox ID="RadTextBox1" runat="server" Width="300px" /></p>
+    <p><telerik:RadButton ID="RadButton1" runat="server" Text="Anfrage senden" />
+       <telerik:RadButton ID="RadButton2" runat="server" Text="Zurück" CausesValidation="false" /></p>
+  </div>
+  <uc:Footer ID="Footer1" runat="server" />
+  <telerik:RadWindowManager ID="RadWindowManager1" runat="server" />
+  <telerik:RadWindow ID="RadWindow1" runat="server" />
+</form>
+</body>
+</html>
