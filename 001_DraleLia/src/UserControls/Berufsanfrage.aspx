@@ -14,7 +14,7 @@
   </script>
   <p>Berufsbezeichnung<br /><telerik:RadTextBox ID="RadTextBox1" runat="server" Width="300px" /></p>
   <p><telerik:RadButton ID="RadButton1" runat="server" Text="Anfrage senden" />
-     <telerik:RadButton ID="RadButton2" runat="server" Text="Schliessen" AutoPostBack="false" OnClientClick="window.close(); return false;" /></p>
+     <telerik:RadButton ID="RadButton2" runat="server" Text="Schliessen" OnClientClick="window.close(); return false;" /></p>
   <telerik:RadWindowManager ID="RadWindowManager1" runat="server" />
   <telerik:RadWindow ID="RadWindow1" runat="server" />
 </form>
