@@ -1,5 +1,4 @@
 using System;
-using ICSharpCode.SharpZipLib.Zip.Compression.Streams;
 using System.IO;
 using System.Collections;
 using System.Text.RegularExpressions;
