@@ -47,7 +47,7 @@ namespace RTE.Converters.CodeLib.Compress
 		public static byte[] Decode(Stream input)
 		{
 			MemoryStream output = new MemoryStream();
-			Deflate(input, output);
+			Inflate(input, output);
 			return output.ToArray();
 		}
 

@@ -50,7 +50,8 @@ namespace Xceed.Compression.Formats
             int done = 0;
             while (count > 0 && !m_ended)
             {
-                if (m_z.avail_in == 0 && !Fill()) break;
+                // The inflater may still hold output when the input has run out.
+                bool more = m_z.avail_in != 0 || Fill();
                 m_z.next_out = buffer;
                 m_z.next_out_index = (uint)offset;
                 m_z.avail_out = (uint)count;
@@ -60,6 +61,7 @@ namespace Xceed.Compression.Formats
                 offset += n;
                 count -= n;
                 done += n;
+                if (n == 0 && !more) break;
                 if (rc == ReturnCode.Z_STREAM_END)
                 {
                     m_ended = true;
