@@ -103,6 +103,9 @@ public class CompressionTests
 				unpacked.Write(Zlib.Decode(new MemoryStream(packed.ToArray())), 0, data.Length);
 				break;
 			case "Lzw":
+				MemoryStream sample = new MemoryStream(); // the example of the PDF reference, 3.3.3
+				Lzw.Encode(new MemoryStream(Encoding.ASCII.GetBytes("-----A---B")), sample);
+				Assert.Equal(new byte[] { 0x80, 0x0B, 0x60, 0x50, 0x22, 0x0C, 0x0C, 0x85, 0x01 }, sample.ToArray());
 				Lzw.Encode(new MemoryStream(data), packed);
 				Lzw.Decode(new MemoryStream(packed.ToArray()), unpacked);
 				break;

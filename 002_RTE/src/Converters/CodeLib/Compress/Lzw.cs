@@ -151,13 +151,17 @@ namespace RTE.Converters.CodeLib.Compress
 		}
 		#endregion
 
-		private static void ClearTable(Hashtable Table)
+		private static void ClearTable(Hashtable Table, bool byEntry = false)
 		{
 			Table.Clear();
 			// Entries 256 and 257 are placeholders so that new entries start at 258.
 			for (int i = 0; i <= EOD; i++)
 			{
-				Table.Add(i, new RTE.Converters.CodeLib.Compress.LempelZivWelch.TableEntry(i));
+				// The encoder looks codes up by entry, the decoder entries by code.
+				if (byEntry)
+					Table.Add(new TableEntry(i), i);
+				else
+					Table.Add(i, new RTE.Converters.CodeLib.Compress.LempelZivWelch.TableEntry(i));
 			}
 		}
 
@@ -179,7 +183,7 @@ namespace RTE.Converters.CodeLib.Compress
 		private static IEnumerable Analyze(Stream input)
 		{
 			Hashtable Table = new Hashtable();
-			ClearTable(Table);
+			ClearTable(Table, true);
 			int bits = 9;
 			ArrayList stack = new ArrayList();
 			// The output always begins with a clear code, matching the decoder's empty starting
@@ -227,7 +231,7 @@ namespace RTE.Converters.CodeLib.Compress
 					}
 					else
 					{
-						ClearTable(Table);
+						ClearTable(Table, true);
 						// The clear code is written at the current width, before the width falls
 						// back to 9.
 						stack.Add(new Pair(ClearTableMarker, bits));
