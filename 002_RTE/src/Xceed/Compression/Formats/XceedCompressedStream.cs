@@ -161,7 +161,7 @@ namespace Xceed.Compression.Formats
         /// </summary>
         private void Deflate(FlushValue flush)
         {
-            byte[] output = new byte[m_buf.Length];
+            byte[] output = m_buf; // only read input uses it
             while (true)
             {
                 m_z.next_out = output;
