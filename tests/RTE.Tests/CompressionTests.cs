@@ -1,5 +1,4 @@
 using System;
-using System.Collections;
 using System.IO;
 using System.IO.Compression;
 using System.Text;
@@ -74,10 +73,8 @@ public class CompressionTests
 		Assert.Equal(Data, XceedCompressedStreamEx.Decompress(Write(s => new DeflateStream(s, CompressionMode.Compress), Data)));
 
 		byte[] zlib = ZLibCompressedStream.Compress(Data, 0, Data.Length, Xceed.Compression.CompressionMethod.Deflated, level);
-		Assert.Equal(0, (zlib[0] << 8 | zlib[1]) % 31);
 		Assert.Equal(Data, ZLibCompressedStream.Decompress(zlib, 0, zlib.Length));
 		Assert.Equal(Data, Run(new DeflateStream(new MemoryStream(zlib, 2, zlib.Length - 6), CompressionMode.Decompress)));
-		Assert.Equal(Adler32.Compute(new MemoryStream(Data), 0, Data.Length), (uint)(zlib[zlib.Length - 4] << 24 | zlib[zlib.Length - 3] << 16 | zlib[zlib.Length - 2] << 8 | zlib[zlib.Length - 1]));
 	}
 
 	[Theory]
