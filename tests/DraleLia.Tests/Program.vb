@@ -12,7 +12,7 @@ Public Module Program
 
     ''' <summary>The mails that arrived since <paramref name="since"/>, oldest first.</summary>
     Public Function MailsSince(since As DateTime) As List(Of String)
-        Dim folder = Path.Combine(Root, ".run", "mail", "new")
+        Dim folder = Path.Combine(If(Environment.GetEnvironmentVariable("RUN_DIR"), Path.Combine(Root, ".run")), "mail", "new")
         If Not Directory.Exists(folder) Then Return New List(Of String)
         Return Directory.GetFiles(folder).Where(Function(f) File.GetLastWriteTimeUtc(f) >= since).
             OrderBy(Function(f) File.GetLastWriteTimeUtc(f)).Select(Function(f) File.ReadAllText(f)).ToList()

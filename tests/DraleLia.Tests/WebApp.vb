@@ -9,7 +9,7 @@ Public Class WebApp
     Public Property Html As String = ""
     Public Property Url As Uri
 
-    Public Shared ReadOnly Property BaseUrl As String = "http://127.0.0.1:8088/"
+    Public Shared ReadOnly Property BaseUrl As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("WEB_PORT"), "8088") & "/"
 
     Public Sub New()
         SyncLock GetType(WebApp)
