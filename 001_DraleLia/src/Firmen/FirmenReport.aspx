@@ -1,0 +1,30 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="DraleLia.Firmenreport" %>
+<%@ Register Assembly="FastReport" Namespace="FastReport.Web" TagPrefix="cc1" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server">
+  <title>Lehrstellenparcours</title>
+  <link rel="stylesheet" href="~/styles/site.css" runat="server" />
+</head>
+<body>
+<form id="form1" runat="server">
+  <telerik:RadScriptManager ID="ScriptManager1" runat="server" />
+  <uc:Header ID="Header1" runat="server" />
+  <uc:Menu1 ID="Menu1" runat="server" />
+  <div class="content">
+    <asp:Panel ID="Panel1" runat="server">
+      <h2>Firmenreport</h2>
+      <cc1:WebReport ID="WebReport1" runat="server" Visible="false" Width="100%" />
+      <p><telerik:RadButton ID="RadButton1" runat="server" Text="Zurück zum Angebot" CausesValidation="false" /></p>
+    </asp:Panel>
+  </div>
+  <uc:Footer ID="Footer1" runat="server" />
+  <asp:SqlDataSource ID="SqlDataSource1" runat="server" ConnectionString="<%$ ConnectionStrings:LPConnectionString %>"
+      SelectCommand="SELECT * FROM firmendaten WHERE firmanr = @firmanr">
+    <SelectParameters>
+      <asp:SessionParameter Name="firmanr" SessionField="Firmanr" Type="Int32" />
+    </SelectParameters>
+  </asp:SqlDataSource>
+</form>
+</body>
+</html>
