@@ -90,9 +90,9 @@ Partial Public Class _Default
                 Session("Firmanr") = oTable_User.Rows(0).Item("Firmanr")
                 Session("Menuhandler") = 2  'Firma
                 If Firma_Aktuell() Then
-                    Response.Redirect("~/firmen/firmendaten1.aspx")
+                    Response.Redirect("~/Firmen/Firmendaten1.aspx")
                 Else
-                    Response.Redirect("~/firmen/firmenaktualisierung.aspx")
+                    Response.Redirect("~/Firmen/Firmenaktualisierung.aspx")
                 End If
             End If
             If oTable_User.Rows(0).Item("Lehrernr") > 0 Then

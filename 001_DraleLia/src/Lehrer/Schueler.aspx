@@ -46,7 +46,7 @@
          <telerik:RadButton ID="btnneuerschueler" runat="server" Text="Neuer Schüler" /></p>
       <p>Vorname<br /><telerik:RadTextBox ID="txtvorname" runat="server" /></p>
       <p>Schulstufe<br /><telerik:RadComboBox ID="cbKlassentyp" runat="server" DataSourceID="SqlDataSource3" DataTextField="Bezeichnung" DataValueField="StufeNr" /></p>
-      <p>Bemerkung<br /><telerik:RadTextBox ID="txtBemerkung" runat="server" TextMode="MultiLine" /></p>
+      <p>Bemerkung<br /><telerik:RadTextBox ID="txtBemerkung" runat="server" Width="300px" /></p>
       <p><asp:CheckBox ID="chkaktiv" runat="server" Text="Aktiv" Checked="true" /></p>
       <p><telerik:RadButton ID="RadButton1" runat="server" Text="Speichern" /></p>
     </asp:Panel>

@@ -1,4 +1,8 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="DraleLia.Berufsanfrage1" %>
+<%-- The page lives beside these user controls, so it registers them itself (web.config's entries don't apply here) --%>
+<%@ Register TagPrefix="uc" TagName="Header1" Src="~/UserControls/Headeruc1.ascx" %>
+<%@ Register TagPrefix="uc" TagName="Menu1" Src="~/UserControls/Menu1.ascx" %>
+<%@ Register TagPrefix="uc" TagName="Footer" Src="~/UserControls/Footer.ascx" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
