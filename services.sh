@@ -9,6 +9,43 @@ start_mail() {
   wait_port "$SMTP_PORT"
 }
 
+PG_BIN=/usr/lib/postgresql/15/bin
+as_pg() { if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else "$@"; fi; }
+psql_pg() { psql -h 127.0.0.1 -p "$PG_PORT" -U postgres -v ON_ERROR_STOP=1 -q "$@"; }
+
+# PostgreSQL on $PG_PORT with a cluster in $PG_DIR; a new database dralelia gets 001_DraleLia/db/*.sql.
+start_pg() {
+  mkdir -p "$RUN_DIR"; touch "$RUN_DIR/pg.log"
+  if [ ! -f "$PG_DIR/PG_VERSION" ]; then
+    rm -rf "$PG_DIR"; mkdir -p "$PG_DIR"
+    [ "$(id -u)" = 0 ] && chown postgres "$PG_DIR"
+    as_pg "$PG_BIN/initdb" -D "$PG_DIR" -U postgres -A trust -E UTF8 --locale=C.UTF-8 >"$RUN_DIR/pg.log"
+  fi
+  [ "$(id -u)" = 0 ] && chown postgres "$RUN_DIR/pg.log"
+  as_pg "$PG_BIN/pg_ctl" -D "$PG_DIR" status >/dev/null ||
+    as_pg "$PG_BIN/pg_ctl" -D "$PG_DIR" -w -s -l "$RUN_DIR/pg.log" \
+      -o "-p $PG_PORT -c listen_addresses=127.0.0.1 -c unix_socket_directories=''" start
+  head -1 "$PG_DIR/postmaster.pid" >"$RUN_DIR/pg.pid"
+  if [ -z "$(psql_pg -d postgres -tAc "select 1 from pg_database where datname = 'dralelia'")" ]; then
+    psql_pg -d postgres -c "create database dralelia"
+    for f in "$ROOT"/001_DraleLia/db/*.sql; do
+      [ -f "$f" ] || continue
+      psql_pg -d dralelia -f "$f" >>"$RUN_DIR/pg.log" 2>&1 ||
+        { echo "loading $f failed, see $RUN_DIR/pg.log" >&2; psql_pg -d postgres -c "drop database dralelia"; return 1; }
+    done
+  fi
+}
+
+# The SQL Server stand-in (stubs/SqlServer) on $TDS_PORT, running on the database of start_pg.
+start_tds() {
+  dotnet build -v q --nologo "$ROOT/stubs/SqlServer/SqlServer.csproj" >"$RUN_DIR/tds-build.log" ||
+    { cat "$RUN_DIR/tds-build.log" >&2; return 1; }
+  dotnet "$ROOT/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" "$TDS_PORT" \
+    "Host=127.0.0.1;Port=$PG_PORT;Username=postgres;Database=dralelia;Search Path=dbo,public" >"$RUN_DIR/tds.log" 2>&1 &
+  echo $! >"$RUN_DIR/tds.pid"
+  wait_port "$TDS_PORT"
+}
+
 wait_port() {
   for i in $(seq 1 100); do
     (echo >/dev/tcp/127.0.0.1/$1) 2>/dev/null && return 0

@@ -9,6 +9,8 @@ dotnet build tests/DraleLia.Tests/DraleLia.Tests.vbproj
 dotnet build tests/RTE.Tests/RTE.Tests.csproj
 trap stop_services EXIT
 start_mail
+start_pg
+start_tds
 xunit="$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)"
 mono "$xunit" tests/DraleLia.Tests/bin/Debug/net48/DraleLia.Tests.dll \
               tests/RTE.Tests/bin/Debug/net48/RTE.Tests.dll -noshadow

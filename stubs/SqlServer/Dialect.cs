@@ -31,7 +31,7 @@ static class Dialect
         sql = Truncate.Replace(sql, "$0 restart identity");
         var top = Top.Match(sql);
         if (top.Success)
-            sql = sql.Remove(top.Index, top.Length).Insert(top.Index, "select" + top.Groups[1].Value).TrimEnd().TrimEnd(';') + " limit " + top.Groups[2].Value;
+            sql = sql.Remove(top.Index, top.Length).Insert(top.Index, "select" + top.Groups[1].Value + " ").TrimEnd().TrimEnd(';') + " limit " + top.Groups[2].Value;
         var order = new List<int>();
         sql = Param.Replace(sql, m =>
         {
