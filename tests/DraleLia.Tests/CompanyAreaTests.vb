@@ -1,0 +1,106 @@
+''' <summary>The company's jobs (issue 10), driven over HTTP as a company user.</summary>
+Public Class CompanyAreaTests
+    ' The offer tab's controls sit in the third user control of Firmendaten1 (ctl04).
+    Const Offer = "ctl04$"
+
+    <Fact>
+    Public Sub Company_confirms_its_entry_for_the_new_round()
+        Company(9101, current:=False)
+        Dim app = Login("firma9101")
+        Assert.EndsWith("/Firmen/Firmenaktualisierung.aspx", app.Url.AbsolutePath)
+        Assert.Contains("bestätigen Sie, dass Sie wieder teilnehmen", app.Html)
+
+        app.Submit(Nothing, "RadButton1")
+
+        Assert.EndsWith("/Firmen/Firmendaten1.aspx", app.Url.AbsolutePath)
+        Assert.True(Value("select aktuell from firma where firmanr = 9101") = True)
+    End Sub
+
+    <Fact>
+    Public Sub Company_edits_its_data()
+        Company(9102)
+        Dim app = Login("firma9102")
+        Assert.Contains("value=""Muster 9102 AG""", app.Html)
+
+        app.Submit(Fields("txtNameZ2", "Filiale Nord", "txtTelefon", "062 555 66 77"), "btnSave")
+
+        Assert.Equal("?Tab=2", app.Url.Query)
+        Assert.Equal("Filiale Nord", Value("select namez2 from firma where firmanr = 9102"))
+        Assert.Equal("062 555 66 77", Value("select tel from firma where firmanr = 9102"))
+    End Sub
+
+    <Fact>
+    Public Sub Company_adds_an_offer()
+        Company(9103)
+        Dim contact = Value("select ansprechpartnernr from ansprechpartner where firmanr = 9103")
+        Dim app = Login("firma9103")
+        app.Get("Firmen/Firmendaten1.aspx?Tab=3")
+
+        app.Submit(Fields("RadListBox1", "7", "RadListBox2", contact.ToString(), "RadListBox3", "3", "RadComboBox1", "2", "RadComboboxKlasse", "3"), Offer & "RadButton1")
+
+        Assert.Equal(1, CInt(Value("select count(*) from firmaberuf where firmanr = 9103 and berufnr = 7 and zeitnr = 3 and anzahl = 2 and klassenr = 3 and ansprechpartnernr = @p0 and aktiv = 1", contact)))
+    End Sub
+
+    <Fact>
+    Public Sub An_offer_needs_a_number_of_places_and_a_contact()
+        Company(9104, contact:=False)
+        Dim app = Login("firma9104")
+        app.Get("Firmen/Firmendaten1.aspx?Tab=3")
+
+        app.Submit(Fields("RadComboBox1", "0"), Offer & "RadButton1")
+        Assert.Contains("Bitte die Anzahl Plätze angeben.", app.Html)
+        app.Submit(Fields("RadComboBox1", "2"), Offer & "RadButton1")
+        Assert.Contains("mind. einen Ansprechpartner", app.Html)
+
+        Assert.Equal(0, CInt(Value("select count(*) from firmaberuf where firmanr = 9104")))
+    End Sub
+
+    <Fact>
+    Public Sub Company_asks_for_a_missing_profession()
+        Company(9105)
+        Dim app = Login("firma9105")
+        app.Get("Firmen/Firmendaten1.aspx?Tab=3")
+        app.Submit(Nothing, Offer & "RadButton4")
+        Assert.EndsWith("/UserControls/Berufsanfrage1.aspx", app.Url.AbsolutePath)
+        Dim since = DateTime.UtcNow.AddSeconds(-1)
+
+        app.Submit(Fields("RadTextBox1", "Drohnenpilot/in 9105"), "RadButton1")
+
+        Assert.Contains("erfolgreich übermittelt", app.Html)
+        Dim mail = MailsSince(since).Single(Function(m) Body(m).Contains("Drohnenpilot/in 9105"))
+        Assert.Contains("To: admin@berufsparcours.example", mail)
+        Assert.Contains("Muster 9105 AG", Body(mail))
+    End Sub
+
+    <Fact>
+    Public Sub A_profession_that_exists_is_not_requested()
+        Company(9106)
+        Dim app = Login("firma9106")
+        Dim since = DateTime.UtcNow.AddSeconds(-1)
+
+        app.Get("UserControls/Berufsanfrage1.aspx")
+        app.Submit(Fields("RadTextBox1", "Informatiker/in"), "RadButton1")
+        Assert.Contains("bereits vorhanden", app.Html)
+        app.Get("UserControls/Berufsanfrage.aspx")
+        app.Submit(Fields("RadTextBox1", "Informatiker/in"), "RadButton1")
+        Assert.Contains("bereits vorhanden", app.Html)
+
+        Assert.DoesNotContain(MailsSince(since), Function(m) Body(m).Contains("Informatiker/in"))
+    End Sub
+
+    <Fact>
+    Public Sub Company_prints_its_offer_report()
+        Company(9107)
+        Sql("insert into firmaberuf (firmaberufnr, firmanr, berufnr, ansprechpartnernr, zeitnr, anzahl, klassenr) values (9107, 9107, 12, 0, 2, 4, 2)")
+        Dim app = Login("firma9107")
+        app.Get("Firmen/Firmendaten1.aspx?Tab=3")
+
+        app.Submit(Nothing, Offer & "RadButton6")
+
+        Assert.EndsWith("/Firmen/FirmenReport.aspx", app.Url.AbsolutePath)
+        Assert.Contains("Firmenreport.frx", app.Html)
+        Assert.Contains("<td>Muster 9107 AG</td>", app.Html)
+        Assert.Contains("<td>Zeichner/in</td>", app.Html)
+        Assert.Contains("<td>Berufsparcours</td>", app.Html)
+    End Sub
+End Class
