@@ -1,7 +1,8 @@
 // SQL Server stand-in (stubs/SqlServer): a small TDS 7.4 server on 127.0.0.1 that Mono's managed
 // System.Data.SqlClient talks to unchanged. It runs each SQL batch, sp_executesql call and stored-procedure
 // RPC on PostgreSQL through Npgsql, after a light translation of the T-SQL the program sends (Dialect.cs).
-// No encryption, no authentication (any user and password are accepted); one PostgreSQL session per client.
+// No encryption, no authentication (any user and password are accepted); each request runs on a pooled
+// PostgreSQL connection of its own (no transactions span requests: the program uses none).
 // Start: dotnet SqlServer.dll <port> "<Npgsql connection string>"   (Initial Catalog picks the database)
 using System.Data;
 using System.Net;
@@ -54,7 +55,7 @@ class Session
     const int DONE_MORE = 1, DONE_ERROR = 2, DONE_COUNT = 0x10, DONE_ATTN = 0x20;
     readonly TcpClient client;
     readonly Stream s;
-    readonly string pgConn;
+    string pgConn;
     NpgsqlConnection db;
     int packetSize = 4096;
     bool fmtOnly, browse;
@@ -83,7 +84,7 @@ class Session
         }
         catch (Exception e) when (e is IOException or SocketException or ObjectDisposedException) { }
         catch (Exception e) { Console.Error.WriteLine(e); }
-        finally { db?.Dispose(); client.Dispose(); }
+        finally { client.Dispose(); }
     }
 
     bool Read(out int type, out int status, out byte[] msg)
@@ -143,12 +144,13 @@ class Session
         string database = Encoding.Unicode.GetString(m, BitConverter.ToUInt16(m, 68), BitConverter.ToUInt16(m, 70) * 2);
         var csb = new NpgsqlConnectionStringBuilder(pgConn);
         if (database != "") csb.Database = database;
-        try { db = new NpgsqlConnection(csb.ConnectionString); db.Open(); }
+        pgConn = csb.ConnectionString;
+        try { using var c = Connect(); }
         catch (Exception e)
         {
             w.Error("Login failed: " + e.Message, 18456, 14); w.Done(0xFD, DONE_ERROR, 0, 0); return;
         }
-        w.Token(0xE3, t => { t.B(1); t.BVarChar(db.Database); t.BVarChar("master"); });
+        w.Token(0xE3, t => { t.B(1); t.BVarChar(csb.Database); t.BVarChar("master"); });
         w.Token(0xE3, t => { t.B(7); t.B(5); t.Bytes(Collation); t.B(0); });
         w.Token(0xE3, t => { t.B(4); t.BVarChar(packetSize.ToString()); t.BVarChar("4096"); });
         w.Token(0xAD, t => { t.B(1); t.Bytes(new byte[] { 0x74, 0, 0, 4 }); t.BVarChar("Microsoft SQL Server"); t.Bytes(new byte[] { 15, 0, 0x07, 0xD0 }); });
@@ -157,11 +159,14 @@ class Session
 
     // ---- SQL batches and RPCs
 
+    NpgsqlConnection Connect() { db = new NpgsqlConnection(pgConn); db.Open(); return db; }
+
     void Batch(TdsWriter w, string text)
     {
         long mark = w.Buf.Length;
         try
         {
+            using var c = Connect();
             int pos = 0;
             foreach (System.Text.RegularExpressions.Match m in Dialect.SetOption.Matches(text))
             {
@@ -181,6 +186,7 @@ class Session
         long mark = w.Buf.Length;
         try
         {
+            using var c = Connect();
             var r = new RpcReader(m, BitConverter.ToInt32(m, 0));
             string proc = r.ProcName();
             r.U16();                                            // option flags
@@ -378,9 +384,9 @@ class RpcReader
                     var b = Take(n);
                     return (name, type switch
                     {
-                        0x26 => n == 1 ? b[0] : n == 2 ? BitConverter.ToInt16(b) : n == 4 ? BitConverter.ToInt32(b) : BitConverter.ToInt64(b),
+                        0x26 => n == 1 ? b[0] : n == 2 ? BitConverter.ToInt16(b) : n == 4 ? BitConverter.ToInt32(b) : (object)BitConverter.ToInt64(b),
                         0x68 => b[0] != 0,
-                        0x6D => n == 4 ? BitConverter.ToSingle(b) : BitConverter.ToDouble(b),
+                        0x6D => n == 4 ? BitConverter.ToSingle(b) : (object)BitConverter.ToDouble(b),
                         0x6E => (n == 4 ? BitConverter.ToInt32(b) : ((long)BitConverter.ToInt32(b) << 32) | BitConverter.ToUInt32(b, 4)) / 10000m,
                         0x6F => n == 4 ? new DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(b)).AddMinutes(BitConverter.ToUInt16(b, 2))
                                        : new DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(b)).AddTicks(BitConverter.ToUInt32(b, 4) * 100000L / 3),
