@@ -13,25 +13,29 @@ PG_BIN=/usr/lib/postgresql/15/bin
 as_pg() { if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else "$@"; fi; }
 psql_pg() { psql -h 127.0.0.1 -p "$PG_PORT" -U postgres -v ON_ERROR_STOP=1 -q "$@"; }
 
-# PostgreSQL on $PG_PORT with a cluster in $PG_DIR; a new database dralelia gets 001_DraleLia/db/*.sql.
+# PostgreSQL on $PG_PORT with a cluster in $PG_DIR (log: $PG_DIR.log); a new database dralelia gets
+# 001_DraleLia/db/*.sql in name order.
 start_pg() {
-  mkdir -p "$RUN_DIR"; touch "$RUN_DIR/pg.log"
+  mkdir -p "$RUN_DIR"
+  if [ "$(id -u)" = 0 ] && ! runuser -u postgres -- test -x "$RUN_DIR"; then
+    PG_DIR="/tmp/dralelia-pg-$PG_PORT"   # user postgres can't reach $RUN_DIR
+  fi
   if [ ! -f "$PG_DIR/PG_VERSION" ]; then
     rm -rf "$PG_DIR"; mkdir -p "$PG_DIR"
     [ "$(id -u)" = 0 ] && chown postgres "$PG_DIR"
-    as_pg "$PG_BIN/initdb" -D "$PG_DIR" -U postgres -A trust -E UTF8 --locale=C.UTF-8 >"$RUN_DIR/pg.log"
+    as_pg "$PG_BIN/initdb" -D "$PG_DIR" -U postgres -A trust -E UTF8 --locale=C.UTF-8 >"$PG_DIR.log"
   fi
-  [ "$(id -u)" = 0 ] && chown postgres "$RUN_DIR/pg.log"
+  touch "$PG_DIR.log"; [ "$(id -u)" = 0 ] && chown postgres "$PG_DIR.log"
   as_pg "$PG_BIN/pg_ctl" -D "$PG_DIR" status >/dev/null ||
-    as_pg "$PG_BIN/pg_ctl" -D "$PG_DIR" -w -s -l "$RUN_DIR/pg.log" \
+    as_pg "$PG_BIN/pg_ctl" -D "$PG_DIR" -w -s -l "$PG_DIR.log" \
       -o "-p $PG_PORT -c listen_addresses=127.0.0.1 -c unix_socket_directories=''" start
   head -1 "$PG_DIR/postmaster.pid" >"$RUN_DIR/pg.pid"
   if [ -z "$(psql_pg -d postgres -tAc "select 1 from pg_database where datname = 'dralelia'")" ]; then
     psql_pg -d postgres -c "create database dralelia"
     for f in "$ROOT"/001_DraleLia/db/*.sql; do
       [ -f "$f" ] || continue
-      psql_pg -d dralelia -f "$f" >>"$RUN_DIR/pg.log" 2>&1 ||
-        { echo "loading $f failed, see $RUN_DIR/pg.log" >&2; psql_pg -d postgres -c "drop database dralelia"; return 1; }
+      psql_pg -d dralelia -f "$f" >>"$PG_DIR.log" 2>&1 ||
+        { echo "loading $f failed, see $PG_DIR.log" >&2; psql_pg -d postgres -c "drop database dralelia"; return 1; }
     done
   fi
 }
