@@ -78,7 +78,7 @@ Public Class DatahandlingTests
     End Sub
 
     ''' <summary>clsDatahandling as the program makes it: its connection string from the configuration.</summary>
-    Private Shared Function Datahandling() As DraleLia.clsDatahandling
+    Friend Shared Function Datahandling() As DraleLia.clsDatahandling
         Dim d = New DraleLia.clsDatahandling()
         Dim port = Environment.GetEnvironmentVariable("TDS_PORT")
         If Not String.IsNullOrEmpty(port) Then d.Connectionstring = d.Connectionstring.Replace(",14330;", "," & port & ";")
