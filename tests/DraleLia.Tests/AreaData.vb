@@ -1,6 +1,9 @@
 Imports System.Data.SqlClient
 Imports System.Text
 
+' The web tests and the database tests share one database (some empty whole tables) and one web host.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Rows the company and teacher tests start from (a user who has registered and been activated), and reading the database and mails.</summary>
 Friend Module AreaData
     Function ConnectionString() As String
@@ -75,6 +78,7 @@ Friend Module AreaData
     ''' <summary>The decoded HTML body of a mail as the mail catcher stored it.</summary>
     Function Body(mail As String) As String
         Dim parts = mail.Replace(vbCrLf, vbLf).Split({vbLf & vbLf}, 2, StringSplitOptions.None)
+        If Not parts(0).Contains("Content-Transfer-Encoding: base64") Then Return parts(1)
         Return Encoding.UTF8.GetString(Convert.FromBase64String(parts(1).Replace(vbLf, "").Trim()))
     End Function
 End Module

@@ -3,10 +3,14 @@ Imports System.Text.RegularExpressions
 ''' <summary>The teacher's jobs (issue 11), driven over HTTP as a teacher.</summary>
 Public Class TeacherAreaTests
     Sub New()
-        ' Offers for level 2 in professions 1, 4 and 8, so that a level-2 pupil may wish them.
-        Sql("delete from firmaberuf where firmaberufnr between 9201 and 9203")
-        For Each beruf In {1, 4, 8}
-            Sql("insert into firmaberuf (firmaberufnr, firmanr, berufnr, anzahl, klassenr) values (@p0, 9200, @p1, 2, 2)", 9200 + Array.IndexOf({1, 4, 8}, beruf) + 1, beruf)
+        ' Offers for level 2 in professions 1, 4, 8 and 9201 (one only these tests use), so that a
+        ' level-2 pupil may wish them.
+        Sql("delete from beruf where berufnr = 9201")
+        Sql("insert into beruf (berufnr, bezeichnung, klassenr) values (9201, 'Testberuf 9201', 2)")
+        Sql("delete from firmaberuf where firmaberufnr between 9201 and 9204")
+        Dim berufe = {1, 4, 8, 9201}
+        For i = 0 To 3
+            Sql("insert into firmaberuf (firmaberufnr, firmanr, berufnr, anzahl, klassenr) values (@p0, 9200, @p1, 2, 2)", 9201 + i, berufe(i))
         Next
     End Sub
 
@@ -63,11 +67,11 @@ Public Class TeacherAreaTests
         app.Submit(Fields("txtname", " ", "txtvorname", "Anna"), "RadButton1")
         Assert.Contains("Name und Vorname vom Schüler sind zwingend zu erfassen", app.Html)
         app.Submit(Fields("txtname", "Meier", "txtvorname", "Anna", "cbKlassentyp", "3"), "RadButton1")
-        app.Submit(Fields("cbBeruf", "1"), "btnInsertBeruf")
+        app.Submit(Fields("cbBeruf", "9201"), "btnInsertBeruf")
         Assert.Contains("Der gewählte Beruf steht für die Schulstufe (Realschule) nicht zur Verfügung.", app.Html)
         app.Submit(Fields("cbKlassentyp", "2"), "RadButton1")
-        app.Submit(Fields("cbBeruf", "1"), "btnInsertBeruf")
-        app.Submit(Fields("cbBeruf", "1"), "btnInsertBeruf")
+        app.Submit(Fields("cbBeruf", "9201"), "btnInsertBeruf")
+        app.Submit(Fields("cbBeruf", "9201"), "btnInsertBeruf")
         Assert.Contains("Der gewählte Beruf wurde dem Schüler bereits zugeordnet.", app.Html)
         app.Submit(Fields("txtBerufnr", "9999"), "btnInsertBeruf")
         Assert.Contains("Die eingegebene Berufsnummer ist ungültig", app.Html)

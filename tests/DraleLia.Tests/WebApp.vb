@@ -14,7 +14,11 @@ Public Class WebApp
     Public Sub New()
         SyncLock GetType(WebApp)
             If Not started Then
-                Dim run = Process.Start(New ProcessStartInfo("bash", "start.sh detach") With {
+                ' When test.sh has started the database already, only the web host is added, so that tests
+                ' running beside this one keep their connections (start.sh would restart everything).
+                Dim command = If(Listening(If(Environment.GetEnvironmentVariable("TDS_PORT"), "14330")),
+                                 "-c ""source services.sh && start_web""", "start.sh detach")
+                Dim run = Process.Start(New ProcessStartInfo("bash", command) With {
                     .WorkingDirectory = Root, .UseShellExecute = False})
                 run.WaitForExit()
                 If run.ExitCode <> 0 Then Throw New Exception("start.sh failed")
@@ -22,6 +26,16 @@ Public Class WebApp
             End If
         End SyncLock
     End Sub
+
+    Private Shared Function Listening(port As String) As Boolean
+        Try
+            Using c As New Sockets.TcpClient("127.0.0.1", CInt(port))
+                Return True
+            End Using
+        Catch ex As Sockets.SocketException
+            Return False
+        End Try
+    End Function
 
     Public Function [Get](path As String) As String
         Return Send(New Uri(New Uri(BaseUrl), path), Nothing)
