@@ -30,6 +30,17 @@ Public Class CompanyAreaTests
     End Sub
 
     <Fact>
+    Public Sub Company_data_without_the_company_name_are_not_saved()
+        Company(9108)
+        Dim app = Login("firma9108")
+
+        app.Submit(Fields("txtNameZ1", "", "txtOrt", "Baden"), "btnSave")
+
+        Assert.Equal("Muster 9108 AG", Value("select namez1 from firma where firmanr = 9108"))
+        Assert.Equal("Aarau", Value("select ort from firma where firmanr = 9108"))
+    End Sub
+
+    <Fact>
     Public Sub Company_adds_an_offer()
         Company(9103)
         Dim contact = Value("select ansprechpartnernr from ansprechpartner where firmanr = 9103")
