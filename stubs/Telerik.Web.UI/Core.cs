@@ -172,7 +172,7 @@ namespace Telerik.Web.UI
         protected override bool EvaluateIsValid()
         {
             var s = Page.Session;
-            string code = s[Key] as string, typed = Page.Request.Form[UniqueID + "$txt"];
+            string code = s[Key] as string, typed = Page.Request.Form[UniqueID + "_code"];
             s.Remove(Key);
             return code != null && typed != null && string.Equals(code, typed.Trim(), StringComparison.OrdinalIgnoreCase);
         }
@@ -194,7 +194,7 @@ namespace Telerik.Web.UI
             w.Write("<span id=\"{0}\" class=\"{1}\"><img alt=\"\" src=\"data:image/svg+xml;base64,{2}\"/><br/>", ClientID,
                 Rad.Css("Captcha", Skin, CssClass), Convert.ToBase64String(Encoding.UTF8.GetBytes(svg.ToString())));
             if (CaptchaTextBoxLabel != "") w.Write("<label for=\"{0}_txt\">{1}</label> ", ClientID, HttpUtility.HtmlEncode(CaptchaTextBoxLabel));
-            w.Write("<input type=\"text\" autocomplete=\"off\" id=\"{0}_txt\" name=\"{1}$txt\" maxlength=\"{2}\" class=\"{3}\"/> ", ClientID, UniqueID, CaptchaMaxLength, CaptchaTextBoxCssClass);
+            w.Write("<input type=\"text\" autocomplete=\"off\" id=\"{0}_txt\" name=\"{1}_code\" maxlength=\"{2}\" class=\"{3}\"/> ", ClientID, UniqueID, CaptchaMaxLength, CaptchaTextBoxCssClass);
             if (!base.IsValid) w.Write("<span style=\"color:{0}\">{1}</span>", System.Drawing.ColorTranslator.ToHtml(ForeColor.IsEmpty ? System.Drawing.Color.Red : ForeColor), Text != "" ? Text : ErrorMessage);
             w.Write("</span>");
         }
@@ -218,7 +218,7 @@ namespace Telerik.Web.UI
         {
             string url = NavigateUrl == "" ? "" : host.ResolveUrl(NavigateUrl);
             int w = Width.IsEmpty ? 500 : (int)Width.Value, h = Height.IsEmpty ? 300 : (int)Height.Value;
-            return "$rad.win(" + Rad.Js(ID ?? "") + "," + Rad.Js(url) + "," + w + "," + h + "," + (AutoSize ? "1" : "0") + "," + Rad.Js(Title) + "," +
+            return "$rad.win(" + Rad.Js(Page != null ? ClientID : ID ?? "") + "," + Rad.Js(url) + "," + w + "," + h + "," + (AutoSize ? "1" : "0") + "," + Rad.Js(Title) + "," +
                    Rad.Js(OnClientClose) + "," + (VisibleOnPageLoad ? "1" : "0") + ");";
         }
         protected override void OnPreRender(EventArgs e) { base.OnPreRender(e); Rad.Startup(this, Script(this)); }

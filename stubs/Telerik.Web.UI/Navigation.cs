@@ -53,7 +53,7 @@ namespace Telerik.Web.UI
         protected override void OnPreRender(EventArgs e) { base.OnPreRender(e); Rad.Script(this); }
         protected override void AddAttributesToRender(HtmlTextWriter w)
         {
-            CssClass = Rad.Css(this is RadContextMenu ? "Menu RadContextMenu" : "Menu", Skin, CssClass + (Flow == "Vertical" ? " rmVertical" : ""));
+            CssClass = Rad.Css("Menu", Skin, CssClass + (this is RadContextMenu ? " RadContextMenu" : "") + (Flow == "Vertical" ? " rmVertical" : ""));
             base.AddAttributesToRender(w);
         }
         protected override void RenderContents(HtmlTextWriter w) => RenderItems(w, Items, "", "rmRootGroup");
@@ -280,6 +280,7 @@ namespace Telerik.Web.UI
     }
 
     /// <summary>Holds page views; only the selected one is shown, all post back.</summary>
+    [ParseChildren(false), PersistChildren(true)]
     public class RadMultiPage : WebControl, IPostBackDataHandler
     {
         public RadMultiPage() : base(HtmlTextWriterTag.Div) { }
