@@ -34,6 +34,14 @@ namespace Telerik.Web.UI
             c.Page.ClientScript.RegisterStartupScript(typeof(Rad), c.UniqueID + "$" + js.GetHashCode(), js, true);
         }
         public static string Js(string s) => s == null ? "null" : HttpUtility.JavaScriptStringEncode(s, true);
+        public static bool TextArea(TextBox t, HtmlTextWriter w)
+        {
+            if (t.TextMode != TextBoxMode.MultiLine) return false;
+            t.RenderBeginTag(w);
+            w.InnerWriter.Write("\r\n" + HttpUtility.HtmlEncode(t.Text));
+            t.RenderEndTag(w);
+            return true;
+        }
         public static string Js(int? i) => i.HasValue ? i.Value.ToString() : "null";
     }
 
@@ -127,6 +135,13 @@ namespace Telerik.Web.UI
             if (!string.IsNullOrEmpty(EmptyMessage)) w.AddAttribute("placeholder", EmptyMessage);
             base.AddAttributesToRender(w);
         }
+        protected override void Render(HtmlTextWriter w) { if (!Rad.TextArea(this, w)) base.Render(w); }
+    }
+
+    /// <summary>A text box whose multi-line text renders without the writer's indentation (Mono puts tabs into the value).</summary>
+    internal class PlainTextBox : TextBox
+    {
+        protected override void Render(HtmlTextWriter w) { if (!Rad.TextArea(this, w)) base.Render(w); }
     }
 
     /// <summary>A submit button; with AutoPostBack=False only its client handler runs.</summary>

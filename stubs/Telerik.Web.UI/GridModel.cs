@@ -54,7 +54,7 @@ namespace Telerik.Web.UI
         public TextBox TextBoxControl => (TextBox)Edit;
         internal override WebControl CreateControl(GridEditableColumn c)
         {
-            var t = new TextBox { TextMode = TextBoxMode, MaxLength = TextBoxMaxLength };
+            var t = new PlainTextBox { TextMode = TextBoxMode, MaxLength = TextBoxMaxLength };
             t.ApplyStyle(TextBoxStyle);
             if (TextBoxMode == TextBoxMode.MultiLine && t.Height.IsEmpty) t.Rows = 5;
             return t;
@@ -75,9 +75,7 @@ namespace Telerik.Web.UI
     public class GridDateTimeColumnEditor : GridTextColumnEditor
     {
         internal override WebControl CreateControl(GridEditableColumn c) => new TextBox();
-        internal override void SetValue(object v) =>
-            Text = v is DateTime d ? d.ToString(string.IsNullOrEmpty((c as GridDateTimeColumn)?.DataFormatString) ? "d" : "d") : v == null || v == DBNull.Value ? "" : Convert.ToString(v);
-        GridEditableColumn c = null;
+        internal override void SetValue(object v) => Text = v is DateTime d ? d.ToString("d") : v == null || v == DBNull.Value ? "" : Convert.ToString(v);
         internal override object GetValue() => Text.Trim() == "" ? null : (object)Text.Trim();
     }
     public abstract class GridBoolColumnEditor : GridColumnEditorBase
@@ -138,10 +136,8 @@ namespace Telerik.Web.UI
         [PersistenceMode(PersistenceMode.InnerProperty)] public TableItemStyle ItemStyle { get; } = new TableItemStyle();
         public Unit Width { get => ItemStyle.Width; set => ItemStyle.Width = value; }
         public GridTableView OwnerTableView => Owner;
-        /// <summary>Fills a data cell of a bound row (dataItem is null when rebuilt from ViewState).</summary>
+        /// <summary>Builds a data cell (already in the tree); sets its values when dataItem is given (kept by the cells' ViewState).</summary>
         internal virtual void InitializeCell(TableCell cell, GridDataItem item, object dataItem) { }
-        internal virtual object CellState(TableCell cell) => null;
-        internal virtual void RestoreCell(TableCell cell, GridDataItem item, object state) { }
     }
 
     public abstract class GridEditableColumn : GridColumn, IGridEditableColumn
@@ -167,12 +163,11 @@ namespace Telerik.Web.UI
             v == null || v == DBNull.Value ? "" : string.IsNullOrEmpty(format) ? Convert.ToString(v) : string.Format(format, v);
         internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem)
         {
-            if (dataItem != null) cell.Text = HttpUtility.HtmlEncode(Display(dataItem));
+            if (dataItem == null) return;
+            cell.Text = HttpUtility.HtmlEncode(Display(dataItem));
             if (cell.Text == "") cell.Text = "&nbsp;";
         }
         internal virtual string Display(object dataItem) => Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataField));
-        internal override object CellState(TableCell cell) => cell.Text;
-        internal override void RestoreCell(TableCell cell, GridDataItem item, object state) => cell.Text = (string)state;
     }
 
     public class GridBoundColumn : GridEditableColumn
@@ -196,11 +191,11 @@ namespace Telerik.Web.UI
         internal override GridColumnEditorBase DefaultEditor() => new GridCheckBoxColumnEditor();
         internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem)
         {
+            var c = new CheckBox { Enabled = false };
+            cell.Controls.Add(c);
             var v = dataItem == null ? null : DataBinder.GetPropertyValue(dataItem, DataField);
-            cell.Controls.Add(new CheckBox { Enabled = false, Checked = v != null && v != DBNull.Value && Convert.ToBoolean(v) });
+            if (dataItem != null) c.Checked = v != null && v != DBNull.Value && Convert.ToBoolean(v);
         }
-        internal override object CellState(TableCell cell) => cell.Controls.Count > 0 && ((CheckBox)cell.Controls[0]).Checked;
-        internal override void RestoreCell(TableCell cell, GridDataItem item, object state) => cell.Controls.Add(new CheckBox { Enabled = false, Checked = (bool)state });
     }
     /// <summary>Shows the list text for the row's value; edits with a drop-down filled from the list data source.</summary>
     public class GridDropDownColumn : GridEditableColumn
@@ -246,13 +241,11 @@ namespace Telerik.Web.UI
         [PersistenceMode(PersistenceMode.InnerProperty), TemplateContainer(typeof(GridItem), BindingDirection.TwoWay)] public ITemplate InsertItemTemplate { get; set; }
         public override bool IsEditable => !ReadOnly && EditItemTemplate != null;
         internal override GridColumnEditorBase DefaultEditor() => null;
-        internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem) => ItemTemplate?.InstantiateIn(cell);
-        internal override object CellState(TableCell cell) => null;
-        internal override void RestoreCell(TableCell cell, GridDataItem item, object state) => ItemTemplate?.InstantiateIn(cell);
+        internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem) { ItemTemplate?.InstantiateIn(cell); item.HasTemplates = true; }
     }
     public class GridHyperLinkColumn : GridColumn
     {
-        public string[] DataNavigateUrlFields { get; set; }
+        [TypeConverter(typeof(StringArrayConverter))] public string[] DataNavigateUrlFields { get; set; }
         public string DataNavigateUrlFormatString { get; set; } = "{0}";
         public string NavigateUrl { get; set; }
         public string DataTextField { get; set; }
@@ -261,18 +254,13 @@ namespace Telerik.Web.UI
         public string Target { get; set; }
         internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem)
         {
-            var h = new HyperLink { Text = Text, NavigateUrl = NavigateUrl ?? "", Target = Target ?? "" };
-            if (dataItem != null)
-            {
-                if (DataTextField != null) h.Text = Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataTextField, string.IsNullOrEmpty(DataTextFormatString) ? "{0}" : DataTextFormatString));
-                if (DataNavigateUrlFields != null)
-                    h.NavigateUrl = string.Format(DataNavigateUrlFormatString, DataNavigateUrlFields.Select(f => DataBinder.GetPropertyValue(dataItem, f.Trim())).ToArray());
-            }
+            var h = new HyperLink { Target = Target ?? "" };
             cell.Controls.Add(h);
+            if (dataItem == null) return;
+            h.Text = DataTextField == null ? Text : DataBinder.GetPropertyValue(dataItem, DataTextField, string.IsNullOrEmpty(DataTextFormatString) ? "{0}" : DataTextFormatString);
+            h.NavigateUrl = DataNavigateUrlFields == null ? NavigateUrl ?? "" :
+                string.Format(DataNavigateUrlFormatString, DataNavigateUrlFields.Select(f => DataBinder.GetPropertyValue(dataItem, f.Trim())).ToArray());
         }
-        internal override object CellState(TableCell cell) { var h = (HyperLink)cell.Controls[0]; return new Pair(h.Text, h.NavigateUrl); }
-        internal override void RestoreCell(TableCell cell, GridDataItem item, object state)
-        { var p = (Pair)state; cell.Controls.Add(new HyperLink { Text = (string)p.First, NavigateUrl = (string)p.Second, Target = Target ?? "" }); }
     }
     /// <summary>A command button in each row (Delete, Select, custom), optionally with a confirm text.</summary>
     public class GridButtonColumn : GridColumn
@@ -287,8 +275,7 @@ namespace Telerik.Web.UI
         public string DataTextField { get; set; }
         public GridButtonColumnType ButtonType { get; set; }
         internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem) =>
-            cell.Controls.Add(GridRender.Button(ButtonType, CommandName, Text, ImageUrl, ConfirmText, item.Grid.Enabled));
-        internal override void RestoreCell(TableCell cell, GridDataItem item, object state) => InitializeCell(cell, item, null);
+            cell.Controls.Add(GridRender.Button(ButtonType, CommandName, Text, ImageUrl, ConfirmText));
     }
     public class GridEditCommandColumn : GridColumn
     {
@@ -299,8 +286,7 @@ namespace Telerik.Web.UI
         public string CancelText { get; set; } = "Abbrechen";
         public string EditImageUrl { get; set; }
         internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem) =>
-            cell.Controls.Add(GridRender.Button(ButtonType, "Edit", EditText, EditImageUrl, null, item.Grid.Enabled));
-        internal override void RestoreCell(TableCell cell, GridDataItem item, object state) => InitializeCell(cell, item, null);
+            cell.Controls.Add(GridRender.Button(ButtonType, "Edit", EditText, EditImageUrl, null));
     }
     public class GridClientSelectColumn : GridColumn { }
 
@@ -311,8 +297,11 @@ namespace Telerik.Web.UI
     }
 
     // ---- items -----------------------------------------------------------------------------
-    public class GridItem : TableRow, INamingContainer
+    public class GridItem : TableRow, INamingContainer, IDataItemContainer
     {
+        internal bool HasTemplates;
+        int IDataItemContainer.DataItemIndex => ItemIndex;
+        int IDataItemContainer.DisplayIndex => ItemIndex;
         internal RadGrid Grid;
         public GridTableView OwnerTableView => Grid?.MasterTableView;
         public GridItemType ItemType { get; internal set; }
@@ -346,10 +335,6 @@ namespace Telerik.Web.UI
         public void ExtractValues(IDictionary values)
         {
             foreach (var p in Editors) values[((GridEditableColumn)p.Key).DataField] = p.Value.GetValue();
-            foreach (var p in CellsByColumn)
-                if (p.Key is GridTemplateColumn && !Editors.ContainsKey(p.Key))
-                    foreach (Control c in p.Value.Controls)
-                        if (c is IBindableControl) { }
             foreach (var t in Templates) foreach (DictionaryEntry e in t.Key.ExtractValues(t.Value)) values[e.Key] = e.Value;
         }
         internal List<KeyValuePair<IBindableTemplate, Control>> Templates = new List<KeyValuePair<IBindableTemplate, Control>>();

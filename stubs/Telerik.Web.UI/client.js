@@ -83,11 +83,33 @@ if (!window.$rad) (function () {
       return false;
     },
     toggle: function (s) { var ul = s.parentNode.querySelector('ul'); if (!ul) return; var open = ul.style.display == 'none'; ul.style.display = open ? '' : 'none'; s.innerHTML = open ? '&#8722;' : '+'; },
-    row: function (tr, e, gridId, f, postback, select) {
-      var idx = tr.getAttribute('data-index'), args = { get_itemIndexHierarchical: function () { return idx; }, get_domEvent: function () { return e; }, get_gridDataItem: function () { return tr; } };
-      var r = $rad.call(f, objs[gridId], args);
-      if (postback && e.type == 'click') __doPostBack(postback, 'RowClick$' + idx);
+    row: function (tr, e, gid, uid, f, pb, sel, multi, onsel) {
+      var t = e.target || e.srcElement;
+      if (e.type == 'click' && t && t.closest && t.closest('a,input,button,select,textarea,label')) return;
+      var g = objs[gid], it = $rad.item(tr, gid), args = { c: 0, get_itemIndexHierarchical: function () { return it.get_itemIndexHierarchical(); },
+        get_domEvent: function () { return e; }, get_gridDataItem: function () { return it; }, get_item: function () { return it; }, set_cancel: function (v) { this.c = v; }, get_cancel: function () { return this.c; } };
+      var r = $rad.call(f, g, args);
+      if (args.c) return false;
+      if (sel && e.type == 'click') { if (!multi) g.get_masterTableView().clearSelectedItems(); it.set_selected(!(multi && it.get_selected())); if (it.get_selected()) $rad.call(onsel, g, args); }
+      if (pb && e.type == 'click') __doPostBack(uid, 'RowClick$' + tr.getAttribute('data-index'));
       return r;
+    },
+    item: function (tr, gid) {
+      var h = document.getElementById(gid + '_sel'), i = tr.getAttribute('data-index');
+      function list() { return h.value ? h.value.split(',') : []; }
+      return { get_element: function () { return tr; }, get_itemIndexHierarchical: function () { return i; }, get_itemIndex: function () { return +i; },
+        get_selected: function () { return list().indexOf(i) >= 0; },
+        set_selected: function (v) { var l = list().filter(function (x) { return x != i; }); if (v) l.push(i); h.value = l.join(','); tr.className = tr.className.replace(/\s*rgSelectedRow/g, '') + (v ? ' rgSelectedRow' : ''); } };
+    },
+    grid: function (id, created) {
+      var root = document.getElementById(id);
+      function rows() { return Array.prototype.filter.call(root.querySelectorAll('tr[data-index]'), function (r) { return r.closest('div.RadGrid') == root; }); }
+      var mtv = { get_dataItems: function () { return rows().map(function (r) { return $rad.item(r, id); }); },
+        get_selectedItems: function () { return mtv.get_dataItems().filter(function (x) { return x.get_selected(); }); },
+        clearSelectedItems: function () { mtv.get_dataItems().forEach(function (x) { x.set_selected(false); }); },
+        selectItem: function (r) { r = typeof r == 'number' ? rows()[r] : r; if (r) $rad.item(r.get_element ? r.get_element() : r, id).set_selected(true); } };
+      var g = $rad.reg(id, { get_element: function () { return root; }, get_masterTableView: function () { return mtv; }, MasterTableView: mtv, get_id: function () { return id; } });
+      $rad.call(created, g, {});
     }
   };
   window.radopen = function (url, name) { var o = objs[name] || $rad.reg(name || 'rw' + (++z), new Win(name, url, 500, 300)); if (url) o.url = url; return o.show(); };
