@@ -34,6 +34,14 @@ namespace Telerik.Web.UI
             c.Page.ClientScript.RegisterStartupScript(typeof(Rad), c.UniqueID + "$" + js.GetHashCode(), js, true);
         }
         public static string Js(string s) => s == null ? "null" : HttpUtility.JavaScriptStringEncode(s, true);
+        public static bool TextArea(TextBox t, HtmlTextWriter w)
+        {
+            if (t.TextMode != TextBoxMode.MultiLine) return false;
+            t.RenderBeginTag(w);
+            w.InnerWriter.Write("\r\n" + HttpUtility.HtmlEncode(t.Text));
+            t.RenderEndTag(w);
+            return true;
+        }
         public static string Js(int? i) => i.HasValue ? i.Value.ToString() : "null";
     }
 
@@ -127,6 +135,13 @@ namespace Telerik.Web.UI
             if (!string.IsNullOrEmpty(EmptyMessage)) w.AddAttribute("placeholder", EmptyMessage);
             base.AddAttributesToRender(w);
         }
+        protected override void Render(HtmlTextWriter w) { if (!Rad.TextArea(this, w)) base.Render(w); }
+    }
+
+    /// <summary>A text box whose multi-line text renders without the writer's indentation (Mono puts tabs into the value).</summary>
+    internal class PlainTextBox : TextBox
+    {
+        protected override void Render(HtmlTextWriter w) { if (!Rad.TextArea(this, w)) base.Render(w); }
     }
 
     /// <summary>A submit button; with AutoPostBack=False only its client handler runs.</summary>
@@ -172,7 +187,7 @@ namespace Telerik.Web.UI
         protected override bool EvaluateIsValid()
         {
             var s = Page.Session;
-            string code = s[Key] as string, typed = Page.Request.Form[UniqueID + "$txt"];
+            string code = s[Key] as string, typed = Page.Request.Form[UniqueID + "_code"];
             s.Remove(Key);
             return code != null && typed != null && string.Equals(code, typed.Trim(), StringComparison.OrdinalIgnoreCase);
         }
@@ -194,7 +209,7 @@ namespace Telerik.Web.UI
             w.Write("<span id=\"{0}\" class=\"{1}\"><img alt=\"\" src=\"data:image/svg+xml;base64,{2}\"/><br/>", ClientID,
                 Rad.Css("Captcha", Skin, CssClass), Convert.ToBase64String(Encoding.UTF8.GetBytes(svg.ToString())));
             if (CaptchaTextBoxLabel != "") w.Write("<label for=\"{0}_txt\">{1}</label> ", ClientID, HttpUtility.HtmlEncode(CaptchaTextBoxLabel));
-            w.Write("<input type=\"text\" autocomplete=\"off\" id=\"{0}_txt\" name=\"{1}$txt\" maxlength=\"{2}\" class=\"{3}\"/> ", ClientID, UniqueID, CaptchaMaxLength, CaptchaTextBoxCssClass);
+            w.Write("<input type=\"text\" autocomplete=\"off\" id=\"{0}_txt\" name=\"{1}_code\" maxlength=\"{2}\" class=\"{3}\"/> ", ClientID, UniqueID, CaptchaMaxLength, CaptchaTextBoxCssClass);
             if (!base.IsValid) w.Write("<span style=\"color:{0}\">{1}</span>", System.Drawing.ColorTranslator.ToHtml(ForeColor.IsEmpty ? System.Drawing.Color.Red : ForeColor), Text != "" ? Text : ErrorMessage);
             w.Write("</span>");
         }
@@ -218,7 +233,7 @@ namespace Telerik.Web.UI
         {
             string url = NavigateUrl == "" ? "" : host.ResolveUrl(NavigateUrl);
             int w = Width.IsEmpty ? 500 : (int)Width.Value, h = Height.IsEmpty ? 300 : (int)Height.Value;
-            return "$rad.win(" + Rad.Js(ID ?? "") + "," + Rad.Js(url) + "," + w + "," + h + "," + (AutoSize ? "1" : "0") + "," + Rad.Js(Title) + "," +
+            return "$rad.win(" + Rad.Js(Page != null ? ClientID : ID ?? "") + "," + Rad.Js(url) + "," + w + "," + h + "," + (AutoSize ? "1" : "0") + "," + Rad.Js(Title) + "," +
                    Rad.Js(OnClientClose) + "," + (VisibleOnPageLoad ? "1" : "0") + ");";
         }
         protected override void OnPreRender(EventArgs e) { base.OnPreRender(e); Rad.Startup(this, Script(this)); }
