@@ -41,6 +41,29 @@ Public Class CompanyAreaTests
     End Sub
 
     <Fact>
+    Public Sub Company_enters_a_contact_with_every_field_and_a_valid_mail_address()
+        Company(9109, contact:=False)
+        Dim app = Login("firma9109")
+        app.Get("Firmen/Firmendaten1.aspx?Tab=2")
+        app.Submit(Nothing, eventTarget:="ctl03$RadGrid1$ctl01$ctl00") ' new record
+        Dim contact = Fields("ed0", "Herr", "ed1", "Neu", "ed2", "Nico", "ed3", "062 3", "ed4", "nico-muster", "ctl03$RadGrid1$ctl03$ed5", "on") ' the check box is named in full: unticked, it isn't in the form
+        Const Insert = "ctl03$RadGrid1$ctl03$ctl01"
+
+        app.Submit(contact, eventTarget:=Insert)
+        Assert.Contains("Die eingegebene E-Mail-Adresse ist ungültig.", app.Html)
+        contact("ed4") = "nico@muster.example"
+        contact("ed3") = " "
+        app.Submit(contact, eventTarget:=Insert)
+        Assert.Contains("Es sind zwinged alle Felder zu befüllen.", app.Html)
+        Assert.Equal(0, CInt(Value("select count(*) from ansprechpartner where firmanr = 9109")))
+        contact("ed3") = "062 3"
+        app.Submit(contact, eventTarget:=Insert)
+
+        Assert.Contains("<td>nico@muster.example</td>", app.Html)
+        Assert.Equal(1, CInt(Value("select count(*) from ansprechpartner where firmanr = 9109 and anrede = 'Herr' and name = 'Neu' and vorname = 'Nico' and tel = '062 3' and email = 'nico@muster.example' and aktiv = 1")))
+    End Sub
+
+    <Fact>
     Public Sub Company_adds_an_offer()
         Company(9103)
         Dim contact = Value("select ansprechpartnernr from ansprechpartner where firmanr = 9103")
@@ -50,6 +73,24 @@ Public Class CompanyAreaTests
         app.Submit(Fields("RadListBox1", "7", "RadListBox2", contact.ToString(), "RadListBox3", "3", "RadComboBox1", "2", "RadComboboxKlasse", "3"), Offer & "RadButton1")
 
         Assert.Equal(1, CInt(Value("select count(*) from firmaberuf where firmanr = 9103 and berufnr = 7 and zeitnr = 3 and anzahl = 2 and klassenr = 3 and ansprechpartnernr = @p0 and aktiv = 1", contact)))
+    End Sub
+
+    <Fact>
+    Public Sub Company_describes_and_withdraws_an_offer()
+        Company(9110)
+        Sql("insert into firmaberuf (firmaberufnr, firmanr, berufnr, ansprechpartnernr, zeitnr, anzahl, klassenr) values (9110, 9110, 12, 0, 2, 4, 2)")
+        Dim app = Login("firma9110")
+        app.Get("Firmen/Firmendaten1.aspx?Tab=3")
+        Assert.DoesNotContain("Zugeteilt", app.Html) ' the admin's column
+
+        app.Submit(Nothing, eventTarget:=Offer & "RadGrid1$ctl02$ctl00") ' edit
+        app.Submit(Fields("ed0", "Arbeitskleider mitbringen", "ed1", "Werkhalle 2"), eventTarget:=Offer & "RadGrid1$ctl03$ctl01")
+        Assert.Equal("Werkhalle 2", Value("select standortbemerkung from firmaberuf where firmaberufnr = 9110"))
+        Assert.Equal("Arbeitskleider mitbringen", Value("select schuelerbemerkung from firmaberuf where firmaberufnr = 9110"))
+        app.Submit(Nothing, eventTarget:=Offer & "RadGrid1$ctl02$ctl01") ' delete
+
+        Assert.False(Value("select aktiv from firmaberuf where firmaberufnr = 9110") = True)
+        Assert.DoesNotContain("<td>Zeichner/in</td>", app.Html)
     End Sub
 
     <Fact>

@@ -29,14 +29,24 @@ Public Class TeacherAreaTests
     End Sub
 
     <Fact>
-    Public Sub A_teacher_without_a_class_stays_on_the_own_data()
+    Public Sub Teacher_enters_a_class_before_the_pupils()
         Teacher(9202, withClass:=False)
         Dim app = Login("lehrer9202")
-
         app.Submit(Nothing, "btnSpeichern")
-
         Assert.EndsWith("/Lehrer/Stammdaten.aspx", app.Url.AbsolutePath)
         Assert.Contains("Es ist noch keine Klasse erfasst.", app.Html)
+        app.Submit(Nothing, eventTarget:="RadGrid1$ctl01$ctl00") ' new record
+        Dim klasse = Fields("ed0", "", "ed1", "2", "ed2", "3", "ed3", "18", "RadGrid1$ctl03$ed4", "on")
+
+        app.Submit(klasse, eventTarget:="RadGrid1$ctl03$ctl01")
+        Assert.Contains("Es sind zwinged alle Felder zu befüllen.", app.Html)
+        klasse("ed0") = "R3b"
+        app.Submit(klasse, eventTarget:="RadGrid1$ctl03$ctl01")
+        Assert.Equal(1, CInt(Value("select count(*) from klasse where lehrernr = 9202 and bezeichnung = 'R3b' and schulhausnr = 2 and klassentyp = 3 and anzahl = 18 and aktiv = 1")))
+        app.Submit(Nothing, "btnSpeichern")
+
+        Assert.EndsWith("/Lehrer/Schueler.aspx", app.Url.AbsolutePath)
+        Assert.Matches(">\s*R3b\s*</option>", app.Html)
     End Sub
 
     <Fact>
@@ -100,6 +110,26 @@ Public Class TeacherAreaTests
         app.Submit(Nothing, eventTarget:="RadAjaxManager1", eventArgument:="ok")
         Assert.Equal("Meier Anna-Lena", Pupils())
         Assert.DoesNotContain("Keller Tim", app.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Teacher_reorders_and_deletes_wishes()
+        Teacher(9207)
+        Sql("insert into schueler (klassenr, klassentyp, name, vorname) values (9207, 2, 'Wunsch', 'Willi')")
+        Dim nr = Value("select schuelernr from schueler where klassenr = 9207")
+        For Each beruf In {1, 4, 8}
+            Sql("insert into schuelerberuf (schuelerberufnr, schuelernr, berufnr, prioritaet) values ((select coalesce(max(schuelerberufnr), 0) + 1 from schuelerberuf), @p0, @p1, @p2)", nr, beruf, Array.IndexOf({1, 4, 8}, beruf) + 1)
+        Next
+        Dim app = Login("lehrer9207")
+        app.Get("Lehrer/Schueler.aspx")
+        app.Submit(Fields("RadListBox1", nr.ToString()), eventTarget:="RadListBox1")
+
+        app.Submit(Nothing, eventTarget:="RadGridSchuelerberuf$ctl03$ctl00") ' edit the second wish
+        app.Submit(Fields("ed1", "5"), eventTarget:="RadGridSchuelerberuf$ctl03$ctl00") ' save
+        app.Submit(Nothing, eventTarget:="RadGridSchuelerberuf$ctl02$ctl01") ' delete the first
+
+        Assert.Equal("8,4", Value("select string_agg(berufnr::text, ',' order by prioritaet) from schuelerberuf where schuelernr = @p0 and aktiv = 1", nr))
+        Assert.Contains("Es sind erst 2 von 3 Berufswünschen erfasst.", Label(app, "lblschuelerstatus"))
     End Sub
 
     <Fact>
