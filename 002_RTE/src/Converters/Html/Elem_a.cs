@@ -9,13 +9,16 @@ namespace RTE.Converters.Html
 {
 	internal class Elem_a : HtmlElement
 	{
-
+		public string href;
+		public string target;
 
 		/// <summary>
 		/// Children are converted in document order, so the layout items keep the source order.
 		/// </summary>
 		public Elem_a(XmlNode node) : base(node)
 		{
+			href = GetstringAttribute(node, "href");
+			target = GetstringAttribute(node, "target");
 			StyleNameValues = ParseStyle(node);
 			foreach (XmlNode n in node.ChildNodes)
 			{ ChildNodes.Add(CreateFromXmlNode(n)); }

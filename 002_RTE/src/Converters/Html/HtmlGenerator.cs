@@ -346,7 +346,7 @@ namespace RTE.Converters.Html
 		/// The target folder is created first, so a picture Path with subfolders can still be
 		/// saved.
 		/// </summary>
-		private static void SaveImageToFile( Image image, string file )
+		private static void SaveImageToFile( System.Drawing.Image image, string file )
 		{
 			string path = Path.GetDirectoryName( file );
 			if( !Directory.Exists( path ) )

@@ -183,7 +183,7 @@ namespace RTE.Converters.LayoutSystem
         public int Width;
         public int Height;
         public string Path;
-        public Image Data;
+        public System.Drawing.Image Data;
         private PictureStyle style;
 
         public override LengthRange GetWidth()

@@ -28,17 +28,17 @@ namespace RTE.Converters.LayoutSystem
             BaseUri = docUri;
         }
 
-        public Image Load(string path)
+        public System.Drawing.Image Load(string path)
         {
             if (!Cache.ContainsKey(path)) 
             {
                 Cache[path] = ReLoad(path);
             }
 
-            return (Image) Cache[path];
+            return (System.Drawing.Image) Cache[path];
         }
 
-        public Image ReLoad(string path)
+        public System.Drawing.Image ReLoad(string path)
         {
             try
             {
@@ -58,7 +58,7 @@ namespace RTE.Converters.LayoutSystem
 
                     memStream.Position = 0;
 
-                    return Image.FromStream(memStream);
+                    return System.Drawing.Image.FromStream(memStream);
                 }
             }
             catch

@@ -60,7 +60,7 @@ namespace RTE.Converters.LayoutSystem
 			}
 		}
 		public float FontSize = 12.0f;
-		public FontStyle FontStyle = FontStyle.Regular;
+		public System.Drawing.FontStyle FontStyle = System.Drawing.FontStyle.Regular;
 		public Color FontColor = Color.Black;
 		public Color FillColor = Color.Transparent;
 		public Alignment Align = Alignment.Left;

@@ -6,7 +6,7 @@ namespace RTE.Converters.Pdf
 	/// <summary>
 	/// OptionalContent
 	/// </summary>
-	internal class OptionalContentMembership:PdfDictionary
+	internal class OptionalContentMembership:OptionaContent
 	{
 		public OptionalContentMembership():base("OCMD"){}
 		

@@ -3,7 +3,7 @@ namespace RTE.Converters.Pdf {
     /// Optional content group dictionary, written with the type name OCG. Every property reads and
     /// writes its own key in this dictionary.
     /// </summary>
-    internal class OptionalContentGroup : PdfDictionary {
+    internal class OptionalContentGroup : OptionaContent {
         public OptionalContentGroup() : base("OCG") { }
 
         public string Name {

@@ -505,7 +505,7 @@ namespace RTE.Converters.Pdf
 			FileSpecification fs = new FileSpecification();
 			// Only the file name is stored, not the directory. The name shown to the reader is the
 			// name argument.
-			fs.FilePath = Path.GetFileName(filepath);
+			fs.FilePath = System.IO.Path.GetFileName(filepath);
 			fs.EmbeddedFile = efDict;
 			
 			AddPdfObject(fs);
