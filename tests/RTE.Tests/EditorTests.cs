@@ -64,6 +64,19 @@ public class EditorTests
 	}
 
 	[Fact]
+	public void Ajax_call_of_an_editor_method_meets_the_licence_check()
+	{
+		string get = Host.Run("EditorPage, RTE.Tests", null);
+		Assert.Contains("var RTEAjaxData={Controls:[\r\n\t{ClientID:'Editor1',UniqueID:'Editor1',Methods:[['CleanWordHTML',1]]}", get);
+
+		string form = "RTEAjaxInvoke_Control=Editor1&RTEAjaxInvoke_Method=CleanWordHTML&RTEAjaxInvoke_Arguments="
+			+ HttpUtility.UrlEncode("-1arg t=-4string-4 v=-4x-4/-2");
+		string answer = Host.Run("EditorPage, RTE.Tests", form, "RTEAjaxInvoke=1");
+		Assert.StartsWith("<ajax><exception t=\"RTE.RTELicenseException\"", answer);
+		Assert.DoesNotContain("<response", answer);
+	}
+
+	[Fact]
 	public void Posted_html_passes_the_filter()
 	{
 		Editor editor = NewEditor();

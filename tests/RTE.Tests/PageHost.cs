@@ -24,10 +24,10 @@ public class PageHost : MarshalByRefObject
 	}
 
 	/// <summary>GET (form null) or POST of the page; returns the response.</summary>
-	public string Run(string pageType, string form)
+	public string Run(string pageType, string form, string query = "")
 	{
 		StringWriter output = new StringWriter();
-		HttpContext context = new HttpContext(new Request(form, output));
+		HttpContext context = new HttpContext(new Request(form, query, output));
 		HttpContext.Current = context;
 		IHttpHandler page = (IHttpHandler)Activator.CreateInstance(Type.GetType(pageType));
 		page.ProcessRequest(context);
@@ -48,8 +48,8 @@ public class PageHost : MarshalByRefObject
 	{
 		private byte[] _body;
 
-		public Request(string form, TextWriter output)
-			: base("page.aspx", "", output)
+		public Request(string form, string query, TextWriter output)
+			: base("page.aspx", query, output)
 		{
 			if (form != null) _body = Encoding.ASCII.GetBytes(form);
 		}
