@@ -1,0 +1,161 @@
+using System;
+using System.Diagnostics;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Text;
+using System.Text.RegularExpressions;
+using System.Web;
+using System.Xml;
+using RTE.Converters.Html;
+using RTE.Converters.LayoutSystem;
+using RTE.Converters.Pdf;
+using RTE.Convertor.PDF;
+using RTE.Impl;
+using Xunit;
+using Path = System.IO.Path;
+
+public class PdfTests
+{
+	const string Page = "<html><head><title>Bericht</title></head><body><h1>Jahresbericht 2024</h1><h2>Firmen</h2>"
+		+ "<table border=\"1\"><tr><th>Name</th><th>Ort</th></tr><tr><td>M\u00fcller AG</td><td>K\u00f6ln</td></tr></table>"
+		+ "<p>Mehr unter <a href=\"http://example.org/info\">Info</a></p><img src=\"pic.png\" width=\"40\"></body></html>";
+
+	const string Words = "Jahresbericht 2024 Firmen Name Ort M\u00fcller AG K\u00f6ln Mehr unter Info";
+
+	/// <summary>The text pdftotext reads from the PDF, words separated by single spaces.</summary>
+	static string PdfText(byte[] pdf)
+	{
+		string file = Path.GetTempFileName();
+		File.WriteAllBytes(file, pdf);
+		ProcessStartInfo psi = new ProcessStartInfo("pdftotext", "-layout -enc UTF-8 " + file + " -");
+		psi.UseShellExecute = false;
+		psi.RedirectStandardOutput = true;
+		psi.RedirectStandardError = true;
+		psi.StandardOutputEncoding = Encoding.UTF8;
+		string text;
+		using (Process p = Process.Start(psi))
+		{
+			text = p.StandardOutput.ReadToEnd();
+			string errors = p.StandardError.ReadToEnd();
+			p.WaitForExit();
+			Assert.True(p.ExitCode == 0 && errors == "", errors);
+		}
+		File.Delete(file);
+		return Regex.Replace(text, @"\s+", " ").Trim();
+	}
+
+	static byte[] Png()
+	{
+		using (Bitmap bitmap = new Bitmap(20, 10))
+		using (MemoryStream ms = new MemoryStream())
+		{
+			using (Graphics g = Graphics.FromImage(bitmap))
+				g.Clear(Color.Red);
+			bitmap.Save(ms, ImageFormat.Png);
+			return ms.ToArray();
+		}
+	}
+
+	[Fact]
+	public void HTML2PDF_saves_a_page_that_reads_back_with_its_text_link_and_image()
+	{
+		TcpListener free = new TcpListener(IPAddress.Loopback, 0);
+		free.Start();
+		int port = ((IPEndPoint)free.LocalEndpoint).Port;
+		free.Stop();
+		string asked = null;
+		byte[] png = Png();
+		using (HttpListener server = new HttpListener())
+		{
+			server.Prefixes.Add("http://127.0.0.1:" + port + "/");
+			server.Start();
+			server.BeginGetContext(delegate (IAsyncResult ar)
+			{
+				HttpListenerContext c = server.EndGetContext(ar);
+				asked = c.Request.Url.AbsolutePath;
+				c.Response.OutputStream.Write(png, 0, png.Length);
+				c.Response.Close();
+			}, null);
+			HttpContext.Current = new HttpContext(new HttpRequest("", "http://127.0.0.1:" + port + "/pages/page.aspx", ""), new HttpResponse(TextWriter.Null));
+			HTML2PDF converter;
+			try
+			{
+				converter = new HTML2PDF(Page);
+			}
+			finally
+			{
+				// with a stand-in context, WebRequest can't read its configuration
+				HttpContext.Current = null;
+			}
+			MemoryStream pdf = new MemoryStream();
+			converter.Save(pdf);
+			Assert.Matches("^/pages/+pic.png$", asked);
+			string raw = Encoding.GetEncoding(1252).GetString(pdf.ToArray());
+			Assert.Contains("/Title (Bericht)", raw);
+			Assert.Contains("/URI (http://example.org/info)", raw);
+			Assert.Contains("/Subtype /Image /Width 20 /Height 10", raw);
+			Assert.Equal(Words, PdfText(pdf.ToArray()));
+		}
+	}
+
+	[Fact]
+	public void HTML2PDF_spreads_a_long_page_over_pages_when_not_single_page()
+	{
+		StringBuilder html = new StringBuilder("<body>");
+		for (int i = 1; i <= 80; i++)
+			html.Append("<p>Zeile " + i + "</p>");
+		HttpContext.Current = new HttpContext(new HttpRequest("", "http://127.0.0.1/page.aspx", ""), new HttpResponse(TextWriter.Null));
+		MemoryStream pdf = new MemoryStream();
+		try
+		{
+			HTML2PDF converter = new HTML2PDF(html + "</body>");
+			converter.RenderSinglePageContent = false;
+			converter.Save(pdf);
+		}
+		finally
+		{
+			HttpContext.Current = null;
+		}
+		string raw = Encoding.GetEncoding(1252).GetString(pdf.ToArray());
+		Assert.Matches(@"/Type /Pages /Kids \[(\d+ 0 R ){2,}\] /Count [2-9]", raw);
+		string text = PdfText(pdf.ToArray());
+		Assert.StartsWith("Zeile 1 Zeile 2 ", text);
+		Assert.EndsWith("Zeile 79 Zeile 80", text);
+	}
+
+	[Fact]
+	public void Layout_engine_saves_a_document_built_from_HTML()
+	{
+		XmlDocument xml = new XmlDocument();
+		XmlElement root = xml.CreateElement("root");
+		xml.AppendChild(root);
+		SafeHtmlParser.ParseHtml(root, Page.Replace("<img src=\"pic.png\" width=\"40\">", ""));
+		Document document = new Document();
+		document.Title = "Bericht";
+		document.Add(HtmlElement.CreateFromXmlNode(root.SelectSingleNode("//body")).CreateDocumentItem(document.Root));
+		Layout layout = new LayoutBuilder().BuildLayout(document, new PageStyle());
+		string file = Path.GetTempFileName();
+		PDFGenerator.SavePDF(file, layout);
+		byte[] pdf = File.ReadAllBytes(file);
+		File.Delete(file);
+		Assert.Equal(Words, PdfText(pdf));
+		Assert.Equal(PdfText(pdf), PdfText(PDFGenerator.GetPdfBytes(layout)));
+	}
+
+	[Fact]
+	public void PdfDocument_saves_text_drawn_on_its_pages()
+	{
+		PdfDocument doc = new PdfDocument(PaperSize.A4);
+		doc.AddFontResource(StandardFont.Helvetica);
+		doc.NewPage().DrawText("Hello from Cologne", 50, 700, StandardFont.Helvetica, 12, RenderMode.Fill);
+		doc.NewPage().DrawText(new string[] { "Seite zwei", "(Ende)" }, 50, 700, StandardFont.Helvetica, 12, 14, RenderMode.Fill);
+		string file = Path.GetTempFileName();
+		doc.Save(file);
+		byte[] pdf = File.ReadAllBytes(file);
+		File.Delete(file);
+		Assert.Equal("Hello from Cologne Seite zwei (Ende)", PdfText(pdf));
+	}
+}
