@@ -794,7 +794,7 @@ namespace RTE.Convertor.PDF
 					arcoform = new PDFForm(this);
 					this.PDFObjectList.Add(arcoform);
 					arcoform.ObjectIndex = this.PDFObjectList.Count;
-					catalog.AddAttribute("ArcoForm", arcoform);
+					catalog.AddAttribute("AcroForm", arcoform);
 				}
 				return arcoform;
 			}

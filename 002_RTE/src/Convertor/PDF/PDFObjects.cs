@@ -183,8 +183,10 @@ namespace RTE.Convertor.PDF
 			foreach(PDFObject field in fields)
 				list.AppendFormat("{0} 0 R ", field.ObjectIndex);
 			list.Append("] ");
-			if(doc.Fonts.Count > 0)
-				list.AppendFormat("/DA (/F1 0 Tf 0 g) /DR << /Font << /F1 {0} 0 R >> >> ", ((PDFObject)doc.Fonts[0]).ObjectIndex);
+			list.Append("/NeedAppearances true /DA (/F1 0 Tf 0 g) /DR << /Font << ");
+			for(int i = 0; i < doc.Fonts.Count; i++)
+				list.AppendFormat("/F{0} {1} 0 R ", i + 1, ((PDFObject)doc.Fonts[i]).ObjectIndex);
+			list.Append(">> >> ");
 			return base.Dictionary(list + extra);
 		}
 	}

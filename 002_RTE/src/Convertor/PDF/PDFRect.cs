@@ -393,7 +393,8 @@ namespace RTE.Convertor.PDF
 					AddText(text, font, true, anchor);
 					return;
 				}
-				w = MeasureText(word, font);
+				if(word.EndsWith(" "))
+					w += (int)Math.Ceiling(font.DrawSize / 4);
 				CurrLine.AddItem(new PDFSubText(word, w, font, ContentType.Text, anchor), font.DrawSize * 0.9f + Shift(font), font.DrawSize * 0.3f);
 				anchor = null;
 			}
@@ -446,17 +447,10 @@ namespace RTE.Convertor.PDF
 			lock(typeof(PDFRect))
 			{
 				if(measure == null)
-				{
 					measure = Graphics.FromImage(new Bitmap(1, 1));
-					measure.PageUnit = GraphicsUnit.Point;
-				}
 				System.Drawing.FontStyle gdiStyle = (style.IsBold ? System.Drawing.FontStyle.Bold : 0) | (style.IsItalic ? System.Drawing.FontStyle.Italic : 0);
 				using(Font font = new Font(style.FontName, Math.Max(1f, style.DrawSize), gdiStyle, GraphicsUnit.Point))
-				using(StringFormat format = (StringFormat)StringFormat.GenericTypographic.Clone())
-				{
-					format.FormatFlags |= StringFormatFlags.MeasureTrailingSpaces;
-					return (int)Math.Ceiling(measure.MeasureString(text, font, PointF.Empty, format).Width);
-				}
+					return (int)Math.Ceiling(measure.MeasureString(text, font, PointF.Empty, StringFormat.GenericTypographic).Width * 72 / measure.DpiX);
 			}
 		}
 		#endregion
@@ -489,7 +483,20 @@ namespace RTE.Convertor.PDF
 				offset = Math.Max(0, offset);
 				float baseline = lineTop + line.Ascent;
 				for(int i = 0; i < line.Items.Count; i++)
-					DrawItem((PDFSubText)line.Items[i], contentLeft + offset + (int)line.Xs[i], baseline, lineTop);
+				{
+					// the words of one run go out together, so a viewer spaces them with its own font
+					PDFSubText item = (PDFSubText)line.Items[i];
+					int j = i;
+					while(item.Type == ContentType.Text && j + 1 < line.Items.Count && ((PDFSubText)line.Items[j + 1]).Type == ContentType.Text
+						&& ((PDFSubText)line.Items[j + 1]).LinkObject == null && ((PDFSubText)line.Items[j + 1]).Style.Equals(item.Style))
+					{
+						j++;
+						item.Content = (string)item.Content + (string)((PDFSubText)line.Items[j]).Content;
+						item.Width += ((PDFSubText)line.Items[j]).Width;
+					}
+					DrawItem(item, contentLeft + offset + (int)line.Xs[i], baseline, lineTop);
+					i = j;
+				}
 				for(int i = 0; i < line.SubCount; i++)
 					line.SubRect(i).Render(contentLeft + offset + line.SubRect(i).Left, lineTop);
 				lineTop += line.LineHeight;
@@ -540,22 +547,22 @@ namespace RTE.Convertor.PDF
 			}
 		}
 
+		/// <summary>
+		/// The control's box and a widget field: text fields and lists hold their value (the viewer
+		/// draws it), buttons and check boxes show their caption or mark in the page.
+		/// </summary>
 		private void DrawForm(HTMLForm form, float x, float y)
 		{
-			Color back = form.Type == FormFieldType.Submit || form.Type == FormFieldType.Reset ? Color.LightGray : Color.White;
+			bool button = form.Type == FormFieldType.CheckBox || form.Type == FormFieldType.Radio || form.Type == FormFieldType.Submit || form.Type == FormFieldType.Reset;
 			Fill(x, y, form.Width, form.Height, Color.Gray);
-			Fill(x + 1, y + 1, form.Width - 2, form.Height - 2, back);
-			string shown = form.Type == FormFieldType.Password ? new string('*', form.Value.Length)
-				: form.Type == FormFieldType.CheckBox || form.Type == FormFieldType.Radio ? (form.Checked ? "x" : "") : form.Value;
-			float py = y + form.Height - 4;
+			Fill(x + 1, y + 1, form.Width - 2, form.Height - 2, button && form.Width > 12 ? Color.LightGray : Color.White);
+			int fontIndex = doc.GetFontIndex(new FontStyle(HTMLTree.defaultFontName, 10, Color.Black, Color.Empty)) + 1;
+			string shown = form.Type == FormFieldType.CheckBox || form.Type == FormFieldType.Radio ? (form.Checked ? "x" : "") : form.Value;
+			float top = y, py = y + form.Height - 4;
 			PDFPageObject page = PageAt(ref py, 0);
-			if(shown.Length > 0)
-			{
-				FontStyle font = new FontStyle(HTMLTree.defaultFontName, 10, Color.Black, Color.Empty);
+			if(button && shown.Length > 0)
 				page.Content.AppendFormat(CultureInfo.InvariantCulture, "BT /F{0} 10 Tf 0 g {1:0.##} {2:0.##} Td ({3}) Tj ET\n",
-					doc.GetFontIndex(font) + 1, x + 3, doc.PageHeight - py, PDFEncoder.PDFStringEncoder(shown));
-			}
-			float top = y;
+					fontIndex, x + 3, doc.PageHeight - py, PDFEncoder.PDFStringEncoder(shown));
 			page = PageAt(ref top, form.Height);
 			PDFObject field = new PDFObject();
 			field.AddAttribute("Type");
@@ -563,12 +570,17 @@ namespace RTE.Convertor.PDF
 			field.AddAttribute("Subtype");
 			field.AddAttribute("Widget");
 			field.AddAttribute("FT");
-			field.AddAttribute(form.Type == FormFieldType.CheckBox || form.Type == FormFieldType.Radio || form.Type == FormFieldType.Submit || form.Type == FormFieldType.Reset ? "Btn"
-				: form.Type == FormFieldType.Select ? "Ch" : "Tx");
+			field.AddAttribute(button ? "Btn" : form.Type == FormFieldType.Select ? "Ch" : "Tx");
+			if(form.Type == FormFieldType.Submit || form.Type == FormFieldType.Reset)
+				field.AddAttribute("Ff", "65536");
 			field.AddAttribute("T", "(" + PDFEncoder.PDFStringEncoder(form.Name) + ")");
-			field.AddAttribute("V", "(" + PDFEncoder.PDFStringEncoder(form.Value) + ")");
+			if(!button)
+				field.AddAttribute("V", "(" + PDFEncoder.PDFStringEncoder(form.Value) + ")");
+			if(form.Type == FormFieldType.Password)
+				field.AddAttribute("Ff", "8192");
 			field.AddAttribute("Rect", String.Format(CultureInfo.InvariantCulture, "[{0:0.##} {1:0.##} {2:0.##} {3:0.##}]", x, doc.PageHeight - top - form.Height, x + form.Width, doc.PageHeight - top));
 			field.AddAttribute("F", "4");
+			field.AddAttribute("DA", String.Format("(/F{0} 10 Tf 0 g)", fontIndex));
 			doc.PDFObjectList.Add(field);
 			field.ObjectIndex = doc.PDFObjectList.Count;
 			page.AddAnnot(field);
