@@ -47,7 +47,7 @@ namespace RTE.Converters.Html
 			a.Parent = container;
 			a.Attributes["name"] = face;
 			a.Attributes["size"] = size;
-			a.Attributes["color"] = color;
+			if (color != Color.Empty) a.Attributes["color"] = color;
 			foreach (HtmlElement o in ChildNodes)
 			{
 				a.Add(o.CreateDocumentItem(container));

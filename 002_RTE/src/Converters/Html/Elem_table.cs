@@ -116,7 +116,7 @@ namespace RTE.Converters.Html
 			res.OwnStyle.Border.Color = bordercolor;
 			res.OwnStyle.CellPadding = cellpadding;
 			res.OwnStyle.CellSpacing = cellspacing;
-			res.OwnStyle.FillColor	 = bgcolor;
+			if (bgcolor != Color.Empty) res.OwnStyle.FillColor = bgcolor;
 
 			// A CSS width replaces the width attribute only when it is absolute; a percentage such
 			// as 50% keeps the attribute value. Unit.Parse keeps only the number, so 200px gives
