@@ -25,8 +25,8 @@ public class PdfTests
 
 	const string Words = "Jahresbericht 2024 Firmen Name Ort M\u00fcller AG K\u00f6ln Mehr unter Info";
 
-	/// <summary>The text pdftotext reads from the PDF, words separated by single spaces.</summary>
-	static string PdfText(byte[] pdf)
+	/// <summary>The text pdftotext reads from the PDF, words separated by single spaces (or as laid out).</summary>
+	static string PdfText(byte[] pdf, bool layout = false)
 	{
 		string file = Path.GetTempFileName();
 		File.WriteAllBytes(file, pdf);
@@ -44,7 +44,7 @@ public class PdfTests
 			Assert.True(p.ExitCode == 0 && errors == "", errors);
 		}
 		File.Delete(file);
-		return Regex.Replace(text, @"\s+", " ").Trim();
+		return layout ? text : Regex.Replace(text, @"\s+", " ").Trim();
 	}
 
 	static byte[] Png()
@@ -124,6 +124,32 @@ public class PdfTests
 		string text = PdfText(pdf.ToArray());
 		Assert.StartsWith("Zeile 1 Zeile 2 ", text);
 		Assert.EndsWith("Zeile 79 Zeile 80", text);
+	}
+
+	[Fact]
+	public void HTML2PDF_places_a_spanning_cell_at_its_first_column_and_links_to_an_anchor()
+	{
+		HttpContext.Current = new HttpContext(new HttpRequest("", "http://127.0.0.1/page.aspx", ""), new HttpResponse(TextWriter.Null));
+		HTML2PDF converter;
+		try
+		{
+			converter = new HTML2PDF("<body><table border=\"1\" width=\"300\"><tr><td colspan=\"2\">Kopf</td></tr><tr><td>Links</td><td>Rechts</td></tr></table>"
+				+ "<a href=\"#ziel\">Sprung</a><p>Mitte</p><p id=\"ziel\">Ziel</p></body>");
+		}
+		finally
+		{
+			HttpContext.Current = null;
+		}
+		MemoryStream pdf = new MemoryStream();
+		converter.Save(pdf);
+		string[] lines = PdfText(pdf.ToArray(), true).Split('\n');
+		Assert.Equal("Kopf", lines[0]);
+		Assert.Matches("^Links +Rechts$", lines[1]);
+		Match link = Regex.Match(Encoding.ASCII.GetString(pdf.ToArray()), @"/Dest \[\d+ 0 R /XYZ 0 ([\d.]+) 0\] /Rect \[[\d.]+ ([\d.]+)");
+		Assert.True(link.Success);
+		// the target (Ziel) stands two lines below the link (Sprung)
+		double below = double.Parse(link.Groups[2].Value, System.Globalization.CultureInfo.InvariantCulture) - double.Parse(link.Groups[1].Value, System.Globalization.CultureInfo.InvariantCulture);
+		Assert.InRange(below, 10, 40);
 	}
 
 	[Fact]

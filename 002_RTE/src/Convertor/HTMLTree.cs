@@ -9,8 +9,8 @@ using RTE.Impl;
 namespace RTE.Convertor
 {
 	/// <summary>
-	/// One parsed element of the old HTML to PDF engine. Text runs are child nodes with the tag
-	/// name "#text". Css holds the style declarations and the presentational attributes.
+	/// One parsed element of the old HTML to PDF engine. The text before its first child element is
+	/// its Text; each later text run is a child node with the tag name "#text". Css holds the style declarations and the presentational attributes.
 	/// </summary>
 	public class HTMLNode
 	{
@@ -160,6 +160,11 @@ namespace RTE.Convertor
 					string text = tagName == "pre" ? child.Value : Regex.Replace(child.Value, @"\s+", " ").Trim();
 					if(text.Length == 0)
 						continue;
+					if(node.Nodes.Count == 0 && node.Text.Length == 0)
+					{
+						node.Text = text;
+						continue;
+					}
 					HTMLNode textNode = new HTMLNode(HTMLNode.TextTag);
 					textNode.Text = text;
 					node.Nodes.Add(textNode);

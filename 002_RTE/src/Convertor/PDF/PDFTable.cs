@@ -107,7 +107,8 @@ namespace RTE.Convertor.PDF
                             }
                         }
 
-                        this[i].SubRect(rectIndex).Left = x;
+                        if (RectInFirstCol(this[i], col, rectIndex))
+                            this[i].SubRect(rectIndex).Left = x;
                     }
                 }
                 else
