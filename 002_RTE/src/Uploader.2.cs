@@ -169,10 +169,10 @@ namespace RTE
       if (folderpath == null)
         throw new ArgumentNullException("folderpath");
 
-      folderpath = folderpath.ToLower();
+      string key = folderpath.ToLower();
       lock (_checkedFolders)
       {
-        if (_checkedFolders.ContainsKey(folderpath))
+        if (_checkedFolders.ContainsKey(key))
           return true;
 
         string testfile = Path.Combine(folderpath, "writetest_" + Guid.NewGuid() + ".txt");
@@ -184,7 +184,7 @@ namespace RTE
             sw.Write("This is a test");
           }
           success = true;
-          _checkedFolders[folderpath] = folderpath;
+          _checkedFolders[key] = folderpath;
         }
         catch { }
         finally

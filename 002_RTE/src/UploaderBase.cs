@@ -126,14 +126,10 @@ namespace RTE
 			get { return DesignMode || Context == null; }
 		}
 
-		/// <summary>Whether the browser runs script; the uploader's output is script-driven.</summary>
+		/// <summary>Whether the client runs the upload script: any client but a search-engine crawler.</summary>
 		protected bool IsBrowserSupportUploadScript
 		{
-			get
-			{
-				HttpBrowserCapabilities caps = Context.Request.Browser;
-				return caps == null || caps.EcmaScriptVersion.Major >= 1 || caps.Browser == "Unknown";
-			}
+			get { return Context.Request.Browser == null || !Context.Request.Browser.Crawler; }
 		}
 
 		#endregion

@@ -1,7 +1,10 @@
 using System;
 using System.Collections.Specialized;
 using System.Configuration;
+using System.Runtime.CompilerServices;
 using System.Web;
+
+[assembly: InternalsVisibleTo("RTE.Tests")]
 
 namespace RTE
 {
