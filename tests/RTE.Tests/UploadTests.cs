@@ -48,3 +48,34 @@ public class UploadTests : IDisposable
 		Assert.Equal("RTELicenseException: Check RichTextEditor License Failed : License File Does Not Exist!", mvc);
 	}
 }
+
+public class FileBrowserTests : IDisposable
+{
+	readonly WebHost _web = new WebHost();
+
+	public void Dispose() { _web.Dispose(); }
+
+	[Fact]
+	public void The_provider_lists_renames_and_deletes_within_the_rights_of_the_configuration()
+	{
+		File.WriteAllText(Path.Combine(_web.Root, "files.config"), @"<rte>
+  <category for='files'>
+    <security name='Extensions'>*.txt</security>
+    <storage id='docs'>
+      <security name='StoragePath'>~/docs</security>
+      <security name='AllowRenameFile'>true</security>
+      <security name='AllowDeleteFile'>true</security>
+    </storage>
+  </category>
+</rte>");
+		string docs = Path.Combine(_web.Root, "docs");
+		Directory.CreateDirectory(Path.Combine(docs, "sub"));
+		Directory.CreateDirectory(Path.Combine(docs, "_thumbnails"));
+		File.WriteAllText(Path.Combine(docs, "a.txt"), "Text");
+		File.WriteAllText(Path.Combine(docs, "c.jpg"), "Bild");
+
+		Assert.Equal("sub/ a.txt \nsub/ b.txt \nsub/ \nNot allowed to delete folders", _web.Send("GET", "test.axd", "job=files"));
+		Assert.True(Directory.Exists(Path.Combine(docs, "sub")));
+		Assert.True(File.Exists(Path.Combine(docs, "c.jpg")));
+	}
+}

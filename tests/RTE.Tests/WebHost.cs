@@ -102,6 +102,11 @@ public class TestHandler : IHttpHandler
 			((IHttpHandler)new UploadPage()).ProcessRequest(context);
 			return;
 		}
+		if (context.Request.QueryString["job"] == "files")
+		{
+			FileBrowser(context);
+			return;
+		}
 		using (MvcUploader uploader = new MvcUploader(context))
 		{
 			uploader.TempDirectory = "~/UploaderTemp";
@@ -115,6 +120,28 @@ public class TestHandler : IHttpHandler
 				context.Response.Write(ex.GetType().Name + ": " + ex.Message);
 			}
 		}
+	}
+	/// <summary>
+	/// Storage "docs" of ~/files.config: lists, renames a.txt, deletes it, and tries to delete a
+	/// folder, which the configuration does not allow; writes a line for each step.
+	/// </summary>
+	static void FileBrowser(HttpContext context)
+	{
+		ConfigFile config = ConfigFile.LoadConfigFile(context.Server.MapPath("~/files.config"));
+		EditorFileManager files = new EditorFileManager(context, config.GetAvailableItems("files")[0], new EditorWebFileProvider());
+		Action list = delegate
+		{
+			foreach (PathItem item in files.GetItems("/", GetItemOption.None))
+				context.Response.Write(item.Name + (item.IsFolder ? "/ " : " "));
+			context.Response.Write("\n");
+		};
+		list();
+		files.RenameFile("/", "a.txt", "b.txt");
+		list();
+		files.DeleteFile("/", "b.txt");
+		list();
+		try { files.DeleteFolder("/", "sub"); }
+		catch (Exception ex) { context.Response.Write(ex.Message); }
 	}
 }
 
