@@ -29,7 +29,7 @@ public class UploadTests : IDisposable
 		Assert.Contains("RTE_AjaxUploader_Initialize", _web.Send("GET", "RTE_Uploader_Resource.axd", "type=script"));
 
 		Match ok1 = Regex.Match(Post("eins.txt", "erste Datei"), @"UploadOK\('7','([0-9a-f-]{36})'");
-		Match ok2 = Regex.Match(Post("zwei.txt", "zweite Datei"), @"UploadOK\('7','([0-9a-f-]{36})'");
+		Match ok2 = Regex.Match(Post("zwei.txt", new string((char)120, 300000)), @"UploadOK\('7','([0-9a-f-]{36})'");
 		Assert.True(ok1.Success && ok2.Success);
 		string refused = Post("bild.jpg", "kein Text");
 		Assert.Contains("UploadError('7'", refused);
