@@ -3,7 +3,7 @@
 set -e
 missing() { for p in "$@"; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done; }
 pkgs=$(missing mono-complete mono-fastcgi-server4 nginx postgresql python3-aiosmtpd)
-lean=$(missing libreoffice-writer-nogui)   # an RTF reader for the RTF tests
+lean=$(missing libreoffice-writer-nogui poppler-utils)   # an RTF reader and a PDF reader for the tests
 if [ -n "$pkgs$lean" ]; then
   apt-get update -q
   [ -z "$pkgs" ] || DEBIAN_FRONTEND=noninteractive apt-get install -y -q $pkgs
