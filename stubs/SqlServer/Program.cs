@@ -296,7 +296,7 @@ class Column
         if (t == typeof(int) || t == typeof(short) || t == typeof(long)) { kind = 'i'; size = t == typeof(int) ? 4 : t == typeof(short) ? 2 : 8; }
         else if (t == typeof(bool)) kind = 'b';
         else if (t == typeof(DateTime) || t == typeof(DateTimeOffset)) kind = 'd';
-        else if (t == typeof(decimal)) { kind = 'n'; precision = c.NumericPrecision is > 0 and <= 38 ? c.NumericPrecision.Value : 38; scale = c.NumericScale ?? (precision == 38 ? 10 : 0); }
+        else if (t == typeof(decimal)) { kind = 'n'; precision = c.NumericPrecision is > 0 and <= 38 ? c.NumericPrecision.Value : 38; scale = c.NumericScale ?? 10; }
         else if (t == typeof(double) || t == typeof(float)) { kind = 'f'; size = t == typeof(double) ? 8 : 4; }
         else if (t == typeof(byte[])) kind = 'x';
         else if (t == typeof(Guid)) kind = 'g';
@@ -389,7 +389,7 @@ class RpcReader
                         0x6D => n == 4 ? BitConverter.ToSingle(b) : (object)BitConverter.ToDouble(b),
                         0x6E => (n == 4 ? BitConverter.ToInt32(b) : ((long)BitConverter.ToInt32(b) << 32) | BitConverter.ToUInt32(b, 4)) / 10000m,
                         0x6F => n == 4 ? new DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(b)).AddMinutes(BitConverter.ToUInt16(b, 2))
-                                       : new DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(b)).AddTicks(BitConverter.ToUInt32(b, 4) * 100000L / 3),
+                                       : new DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(b)).AddTicks((BitConverter.ToUInt32(b, 4) * 100000L + 1) / 3),
                         _ => new Guid(b),
                     });
                 }
