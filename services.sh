@@ -59,9 +59,14 @@ wait_port() {
 }
 
 stop_services() {
+  local pids=""
   for f in "$RUN_DIR"/*.pid; do
     [ -f "$f" ] || continue
+    pids="$pids $(cat "$f")"
     kill "$(cat "$f")" 2>/dev/null || true
     rm -f "$f"
+  done
+  for p in $pids; do   # until they are gone (PostgreSQL ends when its clients have), so a restart finds the ports free
+    for i in $(seq 1 100); do kill -0 "$p" 2>/dev/null || break; sleep 0.1; done
   done
 }

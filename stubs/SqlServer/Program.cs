@@ -178,7 +178,7 @@ class Session
             Execute(w, text[pos..], null, false);
             w.Done(0xFD, 0, 0, 0);
         }
-        catch (Exception e) { Fail(w, mark, e, 0xFD); }
+        catch (Exception e) { fmtOnly = browse = false; Fail(w, mark, e, 0xFD); }   // the batch's own SET ... OFF did not run
     }
 
     void Rpc(TdsWriter w, byte[] m)
