@@ -162,6 +162,6 @@ Public Class DatabaseTests
 
     Private Function Assigned() As String()
         Dim t = db.Get_Tabledata("Select sb.schuelernr, z.firmaberufnr from zuteilung z inner join schuelerberuf sb on sb.schuelerberufnr = z.schuelerberufnr where z.aktiv=1 order by sb.schuelernr, z.firmaberufnr", False, True)
-        Return t.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r(0) & ":" & r(1)).ToArray()
+        Return t.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0) & ":" & r(1))).ToArray()
     End Function
 End Class
