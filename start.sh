@@ -13,8 +13,8 @@ stop_services
 dotnet build 001_DraleLia/src/DraleLia.vbproj -v q -nologo
 [ "$1" = detach ] || trap stop_services EXIT INT TERM
 start_mail
-declare -F start_pg >/dev/null && start_pg
-declare -F start_tds >/dev/null && start_tds
+start_pg
+start_tds
 start_web
 echo "DraleLia runs at http://127.0.0.1:$WEB_PORT/Default.aspx (mails in $MAIL_DIR/new)"
 [ "$1" = detach ] || wait

@@ -18,7 +18,8 @@ Console.WriteLine("SQL Server stand-in listening on 127.0.0.1:" + args[0]);
 while (true)
 {
     var client = await listener.AcceptTcpClientAsync();
-    _ = Task.Run(() => new Session(client, args[1]).Run());
+    // A thread of its own a connection: sessions block on their socket, which would starve the thread pool.
+    new Thread(() => new Session(client, args[1]).Run()) { IsBackground = true }.Start();
 }
 
 /// <summary>The tokens of a server answer, written little-endian into one buffer.</summary>
