@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Text
 Imports System.Text.RegularExpressions
 
-''' <summary>Starts the program as start.sh does (once for the test run) and drives its pages over HTTP.</summary>
+''' <summary>Starts the program with start.sh unless it runs already (test.sh starts it) and drives its pages over HTTP.</summary>
 Public Class WebApp
     Private Shared started As Boolean
     Private ReadOnly cookies As New CookieContainer()
@@ -13,7 +13,7 @@ Public Class WebApp
 
     Public Sub New()
         SyncLock GetType(WebApp)
-            If Not started Then
+            If Not started AndAlso Not Listening() Then
                 Dim run = Process.Start(New ProcessStartInfo("bash", "start.sh detach") With {
                     .WorkingDirectory = Root, .UseShellExecute = False})
                 run.WaitForExit()
@@ -22,6 +22,16 @@ Public Class WebApp
             End If
         End SyncLock
     End Sub
+
+    Private Shared Function Listening() As Boolean
+        Try
+            Using c As New Sockets.TcpClient("127.0.0.1", New Uri(BaseUrl).Port)
+                Return True
+            End Using
+        Catch ex As Sockets.SocketException
+            Return False
+        End Try
+    End Function
 
     Public Function [Get](path As String) As String
         Return Send(New Uri(New Uri(BaseUrl), path), Nothing)
