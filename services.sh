@@ -77,6 +77,9 @@ start_web() {
     >"$RUN_DIR/fastcgi.log" 2>&1 &
   echo $! >"$RUN_DIR/fastcgi.pid"
   wait_port "$FASTCGI_PORT"
+  # The code writes its URLs in mixed case (~/firmen/ and ~/Firmen/): each page answers to any case.
+  local rewrites=$(cd "$ROOT/001_DraleLia/src" && find . -iname '*.aspx' -not -path './bin/*' -not -path './obj/*' |
+    sed 's|^\.||' | awk '{ re=$0; gsub(/\./, "\\.", re); printf "    rewrite \"(?i)^%s$\" %s break;\n", re, $0 }')
   cat >"$RUN_DIR/nginx/nginx.conf" <<CONF
 user root;
 worker_processes 1;
@@ -95,10 +98,12 @@ http {
   server {
     listen 127.0.0.1:$WEB_PORT;
     root $ROOT/001_DraleLia/src;
+$rewrites
     location / {
       fastcgi_pass 127.0.0.1:$FASTCGI_PORT;
       include /etc/nginx/fastcgi_params;
       fastcgi_param PATH_INFO "";
+      fastcgi_param REQUEST_URI \$uri\$is_args\$args;
       fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
     }
   }

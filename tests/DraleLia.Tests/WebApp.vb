@@ -77,6 +77,12 @@ Public Class WebApp
         Return Send(New Uri(Url, action), body)
     End Function
 
+    ''' <summary>The code the page's captcha shows (its image is an SVG with the characters as text).</summary>
+    Public Function CaptchaCode() As String
+        Dim svg = Encoding.UTF8.GetString(Convert.FromBase64String(Regex.Match(Html, "src=""data:image/svg\+xml;base64,([^""]+)""").Groups(1).Value))
+        Return String.Concat(Regex.Matches(svg, "<text[^>]*>([^<]*)</text>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
+    End Function
+
     Private Shared Function NameMatches(name As String, key As String) As Boolean
         Return name IsNot Nothing AndAlso (name = key OrElse name.EndsWith("$" & key))
     End Function
