@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Text
 Imports System.Text.RegularExpressions
 
-''' <summary>Starts the program as start.sh does (once for the test run) and drives its pages over HTTP.</summary>
+''' <summary>Starts the program with start.sh unless it runs already (test.sh starts it) and drives its pages over HTTP.</summary>
 Public Class WebApp
     Private Shared started As Boolean
     Private ReadOnly cookies As New CookieContainer()
@@ -13,12 +13,8 @@ Public Class WebApp
 
     Public Sub New()
         SyncLock GetType(WebApp)
-            If Not started Then
-                ' When test.sh has started the database already, only the web host is added, so that tests
-                ' running beside this one keep their connections (start.sh would restart everything).
-                Dim command = If(Listening(If(Environment.GetEnvironmentVariable("TDS_PORT"), "14330")),
-                                 "-c ""source services.sh && start_web""", "start.sh detach")
-                Dim run = Process.Start(New ProcessStartInfo("bash", command) With {
+            If Not started AndAlso Not Listening() Then
+                Dim run = Process.Start(New ProcessStartInfo("bash", "start.sh detach") With {
                     .WorkingDirectory = Root, .UseShellExecute = False})
                 run.WaitForExit()
                 If run.ExitCode <> 0 Then Throw New Exception("start.sh failed")
@@ -27,9 +23,9 @@ Public Class WebApp
         End SyncLock
     End Sub
 
-    Private Shared Function Listening(port As String) As Boolean
+    Private Shared Function Listening() As Boolean
         Try
-            Using c As New Sockets.TcpClient("127.0.0.1", CInt(port))
+            Using c As New Sockets.TcpClient("127.0.0.1", New Uri(BaseUrl).Port)
                 Return True
             End Using
         Catch ex As Sockets.SocketException
@@ -79,6 +75,12 @@ Public Class WebApp
         Dim action = WebUtility.HtmlDecode(If(Attr(form, "action"), Url.PathAndQuery))
         Dim body = String.Join("&", values.Select(Function(v) Uri.EscapeDataString(v.Key) & "=" & Uri.EscapeDataString(If(v.Value, ""))))
         Return Send(New Uri(Url, action), body)
+    End Function
+
+    ''' <summary>The code the page's captcha shows (its image is an SVG with the characters as text).</summary>
+    Public Function CaptchaCode() As String
+        Dim svg = Encoding.UTF8.GetString(Convert.FromBase64String(Regex.Match(Html, "src=""data:image/svg\+xml;base64,([^""]+)""").Groups(1).Value))
+        Return String.Concat(Regex.Matches(svg, "<text[^>]*>([^<]*)</text>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
     End Function
 
     Private Shared Function NameMatches(name As String, key As String) As Boolean
