@@ -90,9 +90,9 @@ Partial Public Class _Default
                 Session("Firmanr") = oTable_User.Rows(0).Item("Firmanr")
                 Session("Menuhandler") = 2  'Firma
                 If Firma_Aktuell() Then
-                    Response.Redirect("~/Firmen/Firmendaten1.aspx")
+                    Response.Redirect("~/firmen/firmendaten1.aspx")
                 Else
-                    Response.Redirect("~/Firmen/Firmenaktualisierung.aspx")
+                    Response.Redirect("~/firmen/firmenaktualisierung.aspx")
                 End If
             End If
             If oTable_User.Rows(0).Item("Lehrernr") > 0 Then

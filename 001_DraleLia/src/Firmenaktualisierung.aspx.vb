@@ -18,6 +18,6 @@ Public Class Firmenaktualisierung
         ' activation returns.
         CLs.Firma_aktivieren(CInt(Session("Firmanr")), CInt(Session("Userid")))
 
-        Response.Redirect("~/Firmen/Firmendaten1.aspx")
+        Response.Redirect("~/firmen/firmendaten1.aspx")
     End Sub
 End Class

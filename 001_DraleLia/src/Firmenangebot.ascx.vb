@@ -78,7 +78,7 @@ Public Class Firmenangebot
     End Sub
 
     Protected Sub RadButton4_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RadButton4.Click
-        Response.Redirect("~/UserControls/Berufsanfrage1.aspx")
+        Response.Redirect("~/usercontrols/Berufsanfrage1.aspx")
 
 
     End Sub

@@ -176,7 +176,7 @@ Public Class Firmendaten
             myDataHandler.UpdateTable("Firma", "Ausbildungsbemerkung", txtAusbildungBemerkung.Text, True, "Firmanr", Key_Firma)
         End If
 
-        Response.Redirect("~/Firmen/Firmendaten1.aspx?Tab=2")
+        Response.Redirect("~/firmen/Firmendaten1.aspx?Tab=2")
     End Sub
 
     Private Shared Function CreateVerificationCode(ByVal alphabet As String, ByVal length As Integer) As String

@@ -88,6 +88,6 @@ Public Class Lehrerreport
     End Sub
 
     Protected Sub RadButton1_Click(sender As Object, e As EventArgs) Handles RadButton1.Click
-        Response.Redirect("~/Lehrer/Schueler.aspx")
+        Response.Redirect("~/lehrer/schueler.aspx")
     End Sub
 End Class

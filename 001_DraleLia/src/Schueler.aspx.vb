@@ -343,7 +343,7 @@ Public Class Schueler
     End Sub
 
     Protected Sub RadButton2_Click2(ByVal sender As Object, ByVal e As System.EventArgs) Handles RadButton2.Click
-        Response.Redirect("~/Lehrer/Stammdaten.aspx")
+        Response.Redirect("~/lehrer/stammdaten.aspx")
     End Sub
 
     Protected Sub Update_Klassen_Status()
@@ -426,7 +426,7 @@ Public Class Schueler
     End Sub
 
     Protected Sub RadButton4_Click(sender As Object, e As EventArgs) Handles RadButton4.Click
-        Response.Redirect("~/Lehrer/Lehrerreport.aspx")
+        Response.Redirect("~/lehrer/lehrerreport.aspx")
     End Sub
 
     Private Sub RadAjaxManager1_AjaxRequest(sender As Object, e As AjaxRequestEventArgs) Handles RadAjaxManager1.AjaxRequest

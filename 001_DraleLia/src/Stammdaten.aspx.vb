@@ -65,7 +65,7 @@ Public Class Stammdaten
         If ds.Tables(0).Rows.Count < 1 Then
             Show_Message(1, "Es ist noch keine Klasse erfasst. Bitte erfassen Sie Ihre Klasse.")
         Else
-            Response.Redirect("~/Lehrer/Schueler.aspx")
+            Response.Redirect("~/lehrer/schueler.aspx")
         End If
 
 

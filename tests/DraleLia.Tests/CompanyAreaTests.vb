@@ -7,12 +7,12 @@ Public Class CompanyAreaTests
     Public Sub Company_confirms_its_entry_for_the_new_round()
         Company(9101, current:=False)
         Dim app = Login("firma9101")
-        Assert.EndsWith("/Firmen/Firmenaktualisierung.aspx", app.Url.AbsolutePath)
+        Assert.EndsWith("/Firmen/Firmenaktualisierung.aspx", app.Url.AbsolutePath, StringComparison.OrdinalIgnoreCase)
         Assert.Contains("bestätigen Sie, dass Sie wieder teilnehmen", app.Html)
 
         app.Submit(Nothing, "RadButton1")
 
-        Assert.EndsWith("/Firmen/Firmendaten1.aspx", app.Url.AbsolutePath)
+        Assert.EndsWith("/Firmen/Firmendaten1.aspx", app.Url.AbsolutePath, StringComparison.OrdinalIgnoreCase)
         Assert.True(Value("select aktuell from firma where firmanr = 9101") = True)
     End Sub
 
@@ -113,7 +113,7 @@ Public Class CompanyAreaTests
         Dim app = Login("firma9105")
         app.Get("Firmen/Firmendaten1.aspx?Tab=3")
         app.Submit(Nothing, Offer & "RadButton4")
-        Assert.EndsWith("/UserControls/Berufsanfrage1.aspx", app.Url.AbsolutePath)
+        Assert.EndsWith("/UserControls/Berufsanfrage1.aspx", app.Url.AbsolutePath, StringComparison.OrdinalIgnoreCase)
         Dim since = DateTime.UtcNow.AddSeconds(-1)
 
         app.Submit(Fields("RadTextBox1", "Drohnenpilot/in 9105"), "RadButton1")
@@ -149,7 +149,7 @@ Public Class CompanyAreaTests
 
         app.Submit(Nothing, Offer & "RadButton6")
 
-        Assert.EndsWith("/Firmen/FirmenReport.aspx", app.Url.AbsolutePath)
+        Assert.EndsWith("/Firmen/FirmenReport.aspx", app.Url.AbsolutePath, StringComparison.OrdinalIgnoreCase)
         Assert.Contains("Firmenreport.frx", app.Html)
         Assert.Contains("<td>Muster 9107 AG</td>", app.Html)
         Assert.Contains("<td>Zeichner/in</td>", app.Html)

@@ -18,12 +18,12 @@ Public Class TeacherAreaTests
     Public Sub Teacher_edits_own_data_and_goes_on_to_the_pupils()
         Teacher(9201)
         Dim app = Login("lehrer9201")
-        Assert.EndsWith("/Lehrer/Stammdaten.aspx", app.Url.AbsolutePath)
+        Assert.EndsWith("/Lehrer/Stammdaten.aspx", app.Url.AbsolutePath, StringComparison.OrdinalIgnoreCase)
         Assert.Contains("value=""Lisa""", app.Html)
 
         app.Submit(Fields("txtNatel", "079 000 11 22", "RadComboBox1", "2"), "btnSpeichern")
 
-        Assert.EndsWith("/Lehrer/Schueler.aspx", app.Url.AbsolutePath)
+        Assert.EndsWith("/Lehrer/Schueler.aspx", app.Url.AbsolutePath, StringComparison.OrdinalIgnoreCase)
         Assert.Equal("079 000 11 22", Value("select natel from web_lehrer where lehrernr = 9201"))
         Assert.Equal(2, CInt(Value("select schulhausnr from web_lehrer where lehrernr = 9201")))
     End Sub
@@ -33,7 +33,7 @@ Public Class TeacherAreaTests
         Teacher(9202, withClass:=False)
         Dim app = Login("lehrer9202")
         app.Submit(Nothing, "btnSpeichern")
-        Assert.EndsWith("/Lehrer/Stammdaten.aspx", app.Url.AbsolutePath)
+        Assert.EndsWith("/Lehrer/Stammdaten.aspx", app.Url.AbsolutePath, StringComparison.OrdinalIgnoreCase)
         Assert.Contains("Es ist noch keine Klasse erfasst.", app.Html)
         app.Submit(Nothing, eventTarget:="RadGrid1$ctl01$ctl00") ' new record
         Dim klasse = Fields("ed0", "", "ed1", "2", "ed2", "3", "ed3", "18", "RadGrid1$ctl03$ed4", "on")
@@ -45,7 +45,7 @@ Public Class TeacherAreaTests
         Assert.Equal(1, CInt(Value("select count(*) from klasse where lehrernr = 9202 and bezeichnung = 'R3b' and schulhausnr = 2 and klassentyp = 3 and anzahl = 18 and aktiv = 1")))
         app.Submit(Nothing, "btnSpeichern")
 
-        Assert.EndsWith("/Lehrer/Schueler.aspx", app.Url.AbsolutePath)
+        Assert.EndsWith("/Lehrer/Schueler.aspx", app.Url.AbsolutePath, StringComparison.OrdinalIgnoreCase)
         Assert.Matches(">\s*R3b\s*</option>", app.Html)
     End Sub
 
@@ -143,7 +143,7 @@ Public Class TeacherAreaTests
 
         app.Submit(Nothing, "RadButton4")
 
-        Assert.EndsWith("/Lehrer/Lehrerreport.aspx", app.Url.AbsolutePath)
+        Assert.EndsWith("/Lehrer/Lehrerreport.aspx", app.Url.AbsolutePath, StringComparison.OrdinalIgnoreCase)
         Assert.Contains("Lehrerreport.frx", app.Html)
         Assert.Contains("<td>Report Rita</td>", app.Html)
         Assert.Contains("<td>Kauffrau/-mann</td>", app.Html)
