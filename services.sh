@@ -95,6 +95,7 @@ http {
   scgi_temp_path $RUN_DIR/nginx/scgi;
   include /etc/nginx/mime.types;
   client_max_body_size 20m;
+  charset utf-8;   # Mono sends text/html without its charset
   server {
     listen 127.0.0.1:$WEB_PORT;
     root $ROOT/001_DraleLia/src;
