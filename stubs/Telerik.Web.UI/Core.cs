@@ -161,6 +161,13 @@ namespace Telerik.Web.UI
             if (js != "") OnClientClick = js + OnClientClick;
             base.AddAttributesToRender(w);
         }
+        // Mono's HtmlForm ignores DefaultButton, so the button itself answers Enter in the form.
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            string d = Page?.Form?.DefaultButton;
+            if (!string.IsNullOrEmpty(d) && (d == UniqueID || d == ID)) Rad.Startup(this, "$rad.defbtn(" + Rad.Js(Page.Form.ClientID) + "," + Rad.Js(ClientID) + ");");
+        }
     }
 
     /// <summary>An image code checked on postback; a validator of the page, valid when hidden.</summary>
@@ -219,7 +226,6 @@ namespace Telerik.Web.UI
     public class RadWindow : WebControl
     {
         public RadWindow() : base(HtmlTextWriterTag.Div) { }
-        internal Control Host;
         public string Skin { get; set; }
         public string NavigateUrl { get => (string)ViewState["url"] ?? ""; set => ViewState["url"] = value; }
         public bool VisibleOnPageLoad { get => (bool)(ViewState["vpl"] ?? false); set => ViewState["vpl"] = value; }

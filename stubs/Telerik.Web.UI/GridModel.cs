@@ -164,10 +164,10 @@ namespace Telerik.Web.UI
         internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem)
         {
             if (dataItem == null) return;
-            cell.Text = HttpUtility.HtmlEncode(Display(dataItem));
+            cell.Text = HttpUtility.HtmlEncode(Show(dataItem));
             if (cell.Text == "") cell.Text = "&nbsp;";
         }
-        internal virtual string Display(object dataItem) => Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataField));
+        internal virtual string Show(object dataItem) => Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataField));
     }
 
     public class GridBoundColumn : GridEditableColumn
@@ -176,7 +176,7 @@ namespace Telerik.Web.UI
         public bool HtmlEncode { get; set; } = true;
         public bool ConvertEmptyStringToNull { get; set; } = true;
         internal override GridColumnEditorBase DefaultEditor() => new GridTextBoxColumnEditor();
-        internal override string Display(object dataItem) => Format(DataBinder.GetPropertyValue(dataItem, DataField), DataFormatString);
+        internal override string Show(object dataItem) => Format(DataBinder.GetPropertyValue(dataItem, DataField), DataFormatString);
     }
     public class GridNumericColumn : GridBoundColumn
     {
@@ -227,7 +227,7 @@ namespace Telerik.Web.UI
             return list;
         }
         internal void Fill(DropDownList d) { foreach (var li in ListItems()) d.Items.Add(new ListItem(li.Text, li.Value)); }
-        internal override string Display(object dataItem)
+        internal override string Show(object dataItem)
         {
             string v = Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataField));
             return ListItems().FirstOrDefault(l => l.Value == v)?.Text ?? v;

@@ -175,18 +175,18 @@ namespace Telerik.Web.UI
         }
 
         static object Save(RadTreeNode n) => new object[] { n.Text, n.Value, n.NavigateUrl, n.Expanded, n.Selected, n.Nodes.Select(Save).ToArray() };
-        static RadTreeNode Load(object o, RadTreeNode parent)
+        static RadTreeNode LoadNode(object o, RadTreeNode parent)
         {
             var a = (object[])o;
             var n = new RadTreeNode { Text = (string)a[0], Value = (string)a[1], NavigateUrl = (string)a[2], Expanded = (bool)a[3], Selected = (bool)a[4], ParentNode = parent };
-            foreach (var c in (object[])a[5]) n.Nodes.Add(Load(c, n));
+            foreach (var c in (object[])a[5]) n.Nodes.Add(LoadNode(c, n));
             return n;
         }
         protected override object SaveViewState() => new Pair(base.SaveViewState(), Nodes.Select(Save).ToArray());
         protected override void LoadViewState(object state)
         {
             var p = (Pair)state; base.LoadViewState(p.First);
-            if (p.Second is object[] a) { Nodes.Clear(); foreach (var o in a) Nodes.Add(Load(o, null)); }
+            if (p.Second is object[] a) { Nodes.Clear(); foreach (var o in a) Nodes.Add(LoadNode(o, null)); }
         }
 
         protected override HtmlTextWriterTag TagKey => HtmlTextWriterTag.Div;

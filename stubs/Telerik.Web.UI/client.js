@@ -82,6 +82,12 @@ if (!window.$rad) (function () {
       }
       return false;
     },
+    defbtn: function (f, b) {
+      document.getElementById(f).addEventListener('keypress', function (e) {
+        var t = e.target;
+        if (e.keyCode == 13 && !/^(TEXTAREA|A|BUTTON|SELECT)$/.test(t.tagName) && t.type != 'submit') { e.preventDefault(); document.getElementById(b).click(); }
+      });
+    },
     toggle: function (s) { var ul = s.parentNode.querySelector('ul'); if (!ul) return; var open = ul.style.display == 'none'; ul.style.display = open ? '' : 'none'; s.innerHTML = open ? '&#8722;' : '+'; },
     row: function (tr, e, gid, uid, f, pb, sel, multi, onsel) {
       var t = e.target || e.srcElement;
