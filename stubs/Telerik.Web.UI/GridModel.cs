@@ -64,6 +64,8 @@ namespace Telerik.Web.UI
     {
         [PersistenceMode(PersistenceMode.InnerProperty), DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public Style NumericTextBoxStyle { get; } = new Style();
+        [PersistenceMode(PersistenceMode.InnerProperty), DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+        public Style NumericTextBox => NumericTextBoxStyle;
         public int DecimalDigits { get; set; } = -1;
         internal override WebControl CreateControl(GridEditableColumn c)
         {

@@ -183,7 +183,7 @@ namespace Telerik.Web.UI
         public int PageCount => AllowPagingNow ? Math.Max(1, (RowCount + MasterTableView.PageSize - 1) / MasterTableView.PageSize) : 1;
         string SortExpression { get => (string)ViewState["se"] ?? ""; set => ViewState["se"] = value; }
         bool SortDesc { get => (bool)(ViewState["sd"] ?? false); set => ViewState["sd"] = value; }
-        List<int> Selected => (List<int>)(ViewState["sel"] ?? (ViewState["sel"] = new List<int>()));
+        readonly List<int> Selected = new List<int>();
         bool AllowPagingNow => MasterTableView.AllowPaging && MasterTableView.PageSize > 0;
 
         public GridDataItemCollection Items => MasterTableView.Items;
@@ -322,9 +322,12 @@ namespace Telerik.Web.UI
                     autoColumns.Add(new GridBoundColumn { DataField = p.Name, HeaderText = p.Name, ReadOnly = p.IsReadOnly && !(rows.FirstOrDefault() is System.Data.DataRowView) });
             ViewState["auto"] = autoColumns.Select(c => c.DataField).ToArray();
         }
+        protected override object SaveViewState() { ViewState["sel"] = string.Join(",", Selected); return base.SaveViewState(); }
         protected override void LoadViewState(object state)
         {
             base.LoadViewState(state);
+            Selected.Clear();
+            Selected.AddRange(((string)ViewState["sel"] ?? "").Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries).Select(int.Parse));
             if (ViewState["auto"] is string[] a) { autoColumns.Clear(); autoColumns.AddRange(a.Select(f => new GridBoundColumn { DataField = f, HeaderText = f })); }
         }
 
