@@ -136,6 +136,8 @@ namespace Telerik.Web.UI
     {
         readonly List<GridBoundColumn> autoColumns = new List<GridBoundColumn>();
         Table table;
+        readonly List<KeyValuePair<TableCell, GridColumn>> columnCells = new List<KeyValuePair<TableCell, GridColumn>>();
+        readonly List<TableCell> spanCells = new List<TableCell>();
         public RadGrid() { MasterTableView = new GridTableView(this); }
         public string Skin { get; set; }
         [PersistenceMode(PersistenceMode.InnerProperty)]
@@ -248,13 +250,14 @@ namespace Telerik.Web.UI
                 if (EditIndex >= rows.Count) EditIndex = -1;
             }
             int count = binding ? rows.Count : (int)(ViewState["n"] ?? 0);
-            var cols = AllColumns.Where(c => c.Visible).ToList();
+            var cols = AllColumns.ToList();
+            columnCells.Clear(); spanCells.Clear();
             table = new Table { CellSpacing = 0, CssClass = ("rgMasterTable " + tv.CssClass).Trim(), Width = tv.Width };
             Controls.Add(table);
             bool top = tv.CommandItemDisplay == GridCommandItemDisplay.Top || tv.CommandItemDisplay == GridCommandItemDisplay.TopAndBottom;
-            if (top) CommandRow(cols.Count);
+            if (top) CommandRow();
             if (tv.ShowHeader) HeaderRow(cols);
-            if (Inserting) EditForm(new GridEditFormInsertItem(), null, null, cols.Count);
+            if (Inserting) EditForm(new GridEditFormInsertItem(), null, null);
             for (int i = 0; i < count; i++)
             {
                 var item = new GridDataItem { Grid = this, ItemIndex = i, ItemType = i % 2 == 0 ? GridItemType.Item : GridItemType.AlternatingItem, InEdit = i == EditIndex };
@@ -270,7 +273,7 @@ namespace Telerik.Web.UI
                 foreach (var c in cols)
                 {
                     var cell = new TableCell(); cell.ApplyStyle(c.ItemStyle);
-                    item.Cells.Add(cell); item.CellsByColumn[c] = cell;
+                    item.Cells.Add(cell); item.CellsByColumn[c] = cell; columnCells.Add(new KeyValuePair<TableCell, GridColumn>(cell, c));
                     if (inPlace && c is GridEditableColumn ec && ec.IsEditable) AddEditor(item, ec, cell, row, i);
                     else if (inPlace && c is GridEditCommandColumn ecc) EditButtons(cell, false);
                     else c.InitializeCell(cell, item, row);
@@ -283,17 +286,18 @@ namespace Telerik.Web.UI
                     tv.DataKeyValues.Add(new DataKey(keys, tv.DataKeyNames));
                     if (item.HasTemplates) item.DataBind();
                 }
-                if (item.InEdit && !inPlace) item.EditFormItem = (GridEditFormItem)EditForm(new GridEditFormItem { ParentItem = item, ItemIndex = i }, item, row, cols.Count);
+                if (item.InEdit && !inPlace) item.EditFormItem = (GridEditFormItem)EditForm(new GridEditFormItem { ParentItem = item, ItemIndex = i }, item, row);
                 if (binding) ItemDataBound?.Invoke(this, new GridItemEventArgs(item));
             }
             if (count == 0 && !Inserting)
             {
                 var r = new GridNoRecordsItem { Grid = this, ItemType = GridItemType.NoRecordsItem };
                 table.Rows.Add(r);
-                r.Cells.Add(new TableCell { ColumnSpan = Math.Max(1, cols.Count), Text = HttpUtility.HtmlEncode(tv.NoMasterRecordsText) });
+                var nc = new TableCell { Text = HttpUtility.HtmlEncode(tv.NoMasterRecordsText) };
+                r.Cells.Add(nc); spanCells.Add(nc);
             }
-            if (AllowPagingNow && (PageCount > 1 || PagerStyle.AlwaysVisible)) PagerRow(cols.Count);
-            if (tv.CommandItemDisplay == GridCommandItemDisplay.Bottom || tv.CommandItemDisplay == GridCommandItemDisplay.TopAndBottom) CommandRow(cols.Count);
+            if (AllowPagingNow && (PageCount > 1 || PagerStyle.AlwaysVisible)) PagerRow();
+            if (tv.CommandItemDisplay == GridCommandItemDisplay.Bottom || tv.CommandItemDisplay == GridCommandItemDisplay.TopAndBottom) CommandRow();
             if (binding)
             {
                 ViewState["n"] = count;
@@ -331,19 +335,19 @@ namespace Telerik.Web.UI
             if (ViewState["auto"] is string[] a) { autoColumns.Clear(); autoColumns.AddRange(a.Select(f => new GridBoundColumn { DataField = f, HeaderText = f })); }
         }
 
-        GridItem Row<T>(T item, int span, GridItemType type) where T : GridItem
+        GridItem Row<T>(T item, GridItemType type) where T : GridItem
         {
             item.Grid = this; item.ItemType = type;
             table.Rows.Add(item);
-            var cell = new TableCell { ColumnSpan = Math.Max(1, span) };
-            item.Cells.Add(cell);
+            var cell = new TableCell();
+            item.Cells.Add(cell); spanCells.Add(cell);
             ItemCreated?.Invoke(this, new GridItemEventArgs(item));
             return item;
         }
-        void CommandRow(int span)
+        void CommandRow()
         {
             var s = MasterTableView.CommandItemSettings;
-            var r = Row(new GridCommandItem { CssClass = "rgCommandRow" }, span, GridItemType.CommandItem);
+            var r = Row(new GridCommandItem { CssClass = "rgCommandRow" }, GridItemType.CommandItem);
             if (s.ShowAddNewRecordButton) r.Cells[0].Controls.Add(GridRender.Button(GridButtonColumnType.LinkButton, "InitInsert", s.AddNewRecordText, null, null));
             if (s.ShowAddNewRecordButton && s.ShowRefreshButton) r.Cells[0].Controls.Add(new LiteralControl(" "));
             if (s.ShowRefreshButton) r.Cells[0].Controls.Add(GridRender.Button(GridButtonColumnType.LinkButton, "RebindGrid", s.RefreshText, null, null));
@@ -355,16 +359,16 @@ namespace Telerik.Web.UI
             foreach (var c in cols)
             {
                 var th = new TableHeaderCell(); th.ApplyStyle(HeaderStyle); th.ApplyStyle(c.HeaderStyle);
-                h.Cells.Add(th);
+                h.Cells.Add(th); columnCells.Add(new KeyValuePair<TableCell, GridColumn>(th, c));
                 if (MasterTableView.AllowSorting && c.AllowSorting && !string.IsNullOrEmpty(c.SortExpression) && c is GridEditableColumn)
                     th.Controls.Add(GridRender.Button(GridButtonColumnType.LinkButton, "Sort", c.HeaderText == "" ? c.SortExpression : c.HeaderText, null, null, c.SortExpression));
                 else th.Text = c.HeaderText == "" ? "&nbsp;" : HttpUtility.HtmlEncode(c.HeaderText);
             }
             ItemCreated?.Invoke(this, new GridItemEventArgs(h));
         }
-        void PagerRow(int span)
+        void PagerRow()
         {
-            var r = Row(new GridPagerItem { CssClass = "rgPager" }, span, GridItemType.Pager);
+            var r = Row(new GridPagerItem { CssClass = "rgPager" }, GridItemType.Pager);
             var cell = r.Cells[0]; cell.ApplyStyle(PagerStyle);
             int n = PageCount, cur = CurrentPageIndex;
             if (cur > 0) cell.Controls.Add(GridRender.Button(GridButtonColumnType.LinkButton, "Page", "«", null, null, "Prev"));
@@ -376,10 +380,10 @@ namespace Telerik.Web.UI
             }
             if (cur < n - 1) { cell.Controls.Add(new LiteralControl(" ")); cell.Controls.Add(GridRender.Button(GridButtonColumnType.LinkButton, "Page", "»", null, null, "Next")); }
         }
-        GridEditableItem EditForm(GridEditFormItem form, GridDataItem parent, object row, int span)
+        GridEditableItem EditForm(GridEditFormItem form, GridDataItem parent, object row)
         {
             var tv = MasterTableView; bool insert = form is GridEditFormInsertItem;
-            Row(form, span, GridItemType.EditFormItem);
+            Row(form, GridItemType.EditFormItem);
             form.CssClass = "rgEditForm";
             var t = new Table { CssClass = "rgEditTable" };
             form.Cells[0].Controls.Add(t);
@@ -495,6 +499,7 @@ namespace Telerik.Web.UI
                     SortCommand?.Invoke(this, sa);
                     if (sa.Canceled) return;
                     if (SortExpression == se) { if (SortDesc) SortExpression = ""; SortDesc = !SortDesc; } else { SortExpression = se; SortDesc = false; }
+                    Selected.Clear();
                     break;
                 case "Select": case "RowClick":
                     if (!AllowMultiRowSelection) Selected.Clear();
@@ -552,6 +557,9 @@ namespace Telerik.Web.UI
                 }
                 if (pb != null) Page.ClientScript.GetPostBackEventReference(this, "");
             }
+            foreach (var p in columnCells) { p.Key.Visible = p.Value.Visible; if (!p.Value.Display) p.Key.Style["display"] = "none"; }
+            int span = Math.Max(1, AllColumns.Count(c => c.Visible));
+            foreach (var c in spanCells) c.ColumnSpan = span;
             base.RenderContents(w);
             w.Write("<input type=\"hidden\" id=\"{0}_sel\" name=\"{1}\" value=\"{2}\"/>", ClientID, UniqueID, string.Join(",", Selected));
             Page.ClientScript.RegisterStartupScript(typeof(Rad), UniqueID, "$rad.grid(" + Rad.Js(ClientID) + "," + Rad.Js(ev.OnGridCreated) + ");", true);
