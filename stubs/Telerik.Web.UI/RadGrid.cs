@@ -274,7 +274,7 @@ namespace Telerik.Web.UI
                 {
                     var cell = new TableCell(); cell.ApplyStyle(c.ItemStyle);
                     item.Cells.Add(cell); item.CellsByColumn[c] = cell; columnCells.Add(new KeyValuePair<TableCell, GridColumn>(cell, c));
-                    if (inPlace && c is GridEditableColumn ec && ec.IsEditable) AddEditor(item, ec, cell, row, i);
+                    if (inPlace && c is GridEditableColumn ec && ec.IsEditable) AddEditor(item, ec, cell, row, cols.IndexOf(c));
                     else if (inPlace && c is GridEditCommandColumn ecc) EditButtons(cell, false);
                     else c.InitializeCell(cell, item, row);
                 }
