@@ -166,9 +166,10 @@ namespace Telerik.Web.UI
         internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem)
         {
             if (dataItem == null) return;
-            cell.Text = HttpUtility.HtmlEncode(Show(dataItem));
+            cell.Text = Encode ? HttpUtility.HtmlEncode(Show(dataItem)) : Show(dataItem);
             if (cell.Text == "") cell.Text = "&nbsp;";
         }
+        internal virtual bool Encode => true;
         internal virtual string Show(object dataItem) => Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataField));
     }
 
@@ -176,6 +177,7 @@ namespace Telerik.Web.UI
     {
         public string DataFormatString { get; set; }
         public bool HtmlEncode { get; set; } = true;
+        internal override bool Encode => HtmlEncode;
         public bool ConvertEmptyStringToNull { get; set; } = true;
         internal override GridColumnEditorBase DefaultEditor() => new GridTextBoxColumnEditor();
         internal override string Show(object dataItem) => Format(DataBinder.GetPropertyValue(dataItem, DataField), DataFormatString);

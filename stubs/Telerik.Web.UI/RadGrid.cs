@@ -127,7 +127,7 @@ namespace Telerik.Web.UI
         public GridColumn GetColumn(string uniqueName) => Grid.AllColumns.FirstOrDefault(c => string.Equals(c.UniqueName, uniqueName, StringComparison.OrdinalIgnoreCase));
         public GridColumn GetColumnSafe(string uniqueName) => GetColumn(uniqueName);
         public GridColumnCollection RenderColumns { get { var c = new GridColumnCollection(); c.AddRange(Grid.AllColumns.Where(x => x.Visible)); return c; } }
-        public void InsertItem() { IsItemInserted = true; Rebind(); }
+        public void InsertItem() { Grid.OpenInsert(); }
         public void ClearEditItems() { Grid.EditIndex = -1; }
     }
 
@@ -136,6 +136,7 @@ namespace Telerik.Web.UI
     {
         readonly List<GridBoundColumn> autoColumns = new List<GridBoundColumn>();
         Table table;
+        bool newInsert;
         readonly List<KeyValuePair<TableCell, GridColumn>> columnCells = new List<KeyValuePair<TableCell, GridColumn>>();
         readonly List<TableCell> spanCells = new List<TableCell>();
         public RadGrid() { MasterTableView = new GridTableView(this); }
@@ -206,7 +207,8 @@ namespace Telerik.Web.UI
         }
         IEnumerable<GridEditableColumn> EditColumns => AllColumns.OfType<GridEditableColumn>().Where(c => c.IsEditable);
 
-        public void Rebind() { RequiresDataBinding = true; DataBind(); }
+        internal void OpenInsert() { Inserting = newInsert = true; EditIndex = -1; Rebind(); }
+        public void Rebind() { RequiresDataBinding = true; DataBind(); newInsert = false; }
         internal IDataSource FindDataSource(string id)
         {
             if (string.IsNullOrEmpty(id)) return null;
@@ -401,7 +403,7 @@ namespace Telerik.Web.UI
                 var cell = new TableCell(); tr.Cells.Add(cell);
                 form.CellsByColumn[c] = cell;
                 AddEditor(form, c, cell, row, idx++);
-                if (insert && c.DefaultInsertValue != null && form.Editors.TryGetValue(c, out var ed) && !Page.IsPostBack) ed.SetValue(c.DefaultInsertValue);
+                if (insert && newInsert && c.DefaultInsertValue != null && form.Editors.TryGetValue(c, out var ed)) ed.SetValue(c.DefaultInsertValue);
             }
             var br = new TableRow(); t.Rows.Add(br);
             var bc = new TableCell { ColumnSpan = 2 }; br.Cells.Add(bc);
@@ -457,7 +459,7 @@ namespace Telerik.Web.UI
                     CancelCommand?.Invoke(this, e);
                     if (e.Canceled) return;
                     EditIndex = -1; Inserting = false; break;
-                case "InitInsert": Inserting = true; EditIndex = -1; break;
+                case "InitInsert": OpenInsert(); return;
                 case "PerformInsert":
                     InsertCommand?.Invoke(this, e);
                     if (e.Canceled) return;
