@@ -64,6 +64,8 @@ namespace Telerik.Web.UI
     {
         [PersistenceMode(PersistenceMode.InnerProperty), DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public Style NumericTextBoxStyle { get; } = new Style();
+        [PersistenceMode(PersistenceMode.InnerProperty), DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+        public Style NumericTextBox => NumericTextBoxStyle;
         public int DecimalDigits { get; set; } = -1;
         internal override WebControl CreateControl(GridEditableColumn c)
         {
@@ -164,19 +166,21 @@ namespace Telerik.Web.UI
         internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem)
         {
             if (dataItem == null) return;
-            cell.Text = HttpUtility.HtmlEncode(Display(dataItem));
+            cell.Text = Encode ? HttpUtility.HtmlEncode(Show(dataItem)) : Show(dataItem);
             if (cell.Text == "") cell.Text = "&nbsp;";
         }
-        internal virtual string Display(object dataItem) => Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataField));
+        internal virtual bool Encode => true;
+        internal virtual string Show(object dataItem) => Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataField));
     }
 
     public class GridBoundColumn : GridEditableColumn
     {
         public string DataFormatString { get; set; }
         public bool HtmlEncode { get; set; } = true;
+        internal override bool Encode => HtmlEncode;
         public bool ConvertEmptyStringToNull { get; set; } = true;
         internal override GridColumnEditorBase DefaultEditor() => new GridTextBoxColumnEditor();
-        internal override string Display(object dataItem) => Format(DataBinder.GetPropertyValue(dataItem, DataField), DataFormatString);
+        internal override string Show(object dataItem) => Format(DataBinder.GetPropertyValue(dataItem, DataField), DataFormatString);
     }
     public class GridNumericColumn : GridBoundColumn
     {
@@ -227,7 +231,7 @@ namespace Telerik.Web.UI
             return list;
         }
         internal void Fill(DropDownList d) { foreach (var li in ListItems()) d.Items.Add(new ListItem(li.Text, li.Value)); }
-        internal override string Display(object dataItem)
+        internal override string Show(object dataItem)
         {
             string v = Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataField));
             return ListItems().FirstOrDefault(l => l.Value == v)?.Text ?? v;
