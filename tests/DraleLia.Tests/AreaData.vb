@@ -74,11 +74,4 @@ Friend Module AreaData
         Next
         Return d
     End Function
-
-    ''' <summary>The decoded HTML body of a mail as the mail catcher stored it.</summary>
-    Function Body(mail As String) As String
-        Dim parts = mail.Replace(vbCrLf, vbLf).Split({vbLf & vbLf}, 2, StringSplitOptions.None)
-        If Not parts(0).Contains("Content-Transfer-Encoding: base64") Then Return parts(1)
-        Return Encoding.UTF8.GetString(Convert.FromBase64String(parts(1).Replace(vbLf, "").Trim()))
-    End Function
 End Module

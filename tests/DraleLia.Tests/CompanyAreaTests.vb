@@ -119,9 +119,9 @@ Public Class CompanyAreaTests
         app.Submit(Fields("RadTextBox1", "Drohnenpilot/in 9105"), "RadButton1")
 
         Assert.Contains("erfolgreich übermittelt", app.Html)
-        Dim mail = MailsSince(since).Single(Function(m) Body(m).Contains("Drohnenpilot/in 9105"))
+        Dim mail = MailsSince(since).Single(Function(m) MailBody(m).Contains("Drohnenpilot/in 9105"))
         Assert.Contains("To: admin@berufsparcours.example", mail)
-        Assert.Contains("Muster 9105 AG", Body(mail))
+        Assert.Contains("Muster 9105 AG", MailBody(mail))
     End Sub
 
     <Fact>
@@ -137,7 +137,7 @@ Public Class CompanyAreaTests
         app.Submit(Fields("RadTextBox1", "Informatiker/in"), "RadButton1")
         Assert.Contains("bereits vorhanden", app.Html)
 
-        Assert.DoesNotContain(MailsSince(since), Function(m) Body(m).Contains("Informatiker/in"))
+        Assert.DoesNotContain(MailsSince(since), Function(m) MailBody(m).Contains("Informatiker/in"))
     End Sub
 
     <Fact>

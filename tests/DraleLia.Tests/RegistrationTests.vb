@@ -1,12 +1,6 @@
 Imports System.Text.RegularExpressions
 
 Public Class RegistrationTests
-    Friend Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2 : d(pairs(i)) = pairs(i + 1) : Next
-        Return d
-    End Function
-
     ''' <summary>The body of the newest mail to <paramref name="address"/> since <paramref name="since"/>.</summary>
     Private Shared Function MailTo(address As String, since As DateTime) As String
         Return MailBody(MailsSince(since).Last(Function(m) m.Contains("To: " & address)))
