@@ -34,6 +34,8 @@ Public Class DelData
 
             If cbboxSchueler.Checked = True Then
                 datahandling.Delete_Schueler()
+                ' The wishes' keys start again at 1, so their assignments go with them.
+                datahandling.Delete_Zuteilung()
             End If
 
             If cbboxFirmenNotAktuell.Checked = True Then

@@ -6,7 +6,9 @@ Public Class MailClient
 
             If Request.QueryString("firmen") = "all" Then
                 RadListBox1.Visible = True
+                RadListBox1.DataBind()
                 RadListBox1.SelectedIndex = 0
+                If RadListBox1.Items.Count > 0 Then Prepare_Mail_1(4, CInt(RadListBox1.SelectedValue))
 
             Else
                 RadListBox1.Visible = False
