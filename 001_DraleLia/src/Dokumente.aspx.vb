@@ -22,13 +22,14 @@ Public Class Dokumente
 
     Protected Sub btnNeu_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNeu.Click
         doknr = dh.Insert_Dokument(txtBezeichnung.Text)
+        RadComboBox1.SelectedValue = doknr.ToString
         ' Rebinding raises DataBound, which reloads title and editor for the now selected entry.
         RadComboBox1.DataBind()
 
     End Sub
 
     Private Sub RadComboBox1_DataBound(sender As Object, e As EventArgs) Handles RadComboBox1.DataBound
-        Update_Dokument()
+        If RadComboBox1.Items.Count > 0 Then Update_Dokument()
     End Sub
 
     Protected Sub RadComboBox1_SelectedIndexChanged(ByVal sender As Object, ByVal e As Telerik.Web.UI.RadComboBoxSelectedIndexChangedEventArgs) Handles RadComboBox1.SelectedIndexChanged
