@@ -67,7 +67,7 @@ stop_services() {
 }
 
 start_web() {
-  mkdir -p "$RUN_DIR/nginx" "$ROOT/001_DraleLia/src/temp"
+  mkdir -p "$RUN_DIR/nginx" "$ROOT/001_DraleLia/src/temp" "$ROOT/001_DraleLia/src/Reporting"
   fastcgi-mono-server4 /applications=/:"$ROOT/001_DraleLia/src" /socket=tcp:127.0.0.1:$FASTCGI_PORT \
     >"$RUN_DIR/fastcgi.log" 2>&1 &
   echo $! >"$RUN_DIR/fastcgi.pid"

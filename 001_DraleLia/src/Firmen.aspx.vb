@@ -15,12 +15,12 @@ Public Class Firmen
             ' The placeholder name marks the new record until its details are edited.
             dh.UpdateTable("Firma", "NameZ1", "*** Neue Firma ***", True, "Firmanr", firmanr)
             ' The redirect happens only when Insert_Firma reports success.
-            Response.Redirect("~/firmen/firmendaten1.aspx?Firmanr=" & firmanr.ToString)
+            Response.Redirect("~/Firmen/Firmendaten1.aspx?Firmanr=" & firmanr.ToString)
         End If
 
     End Sub
 
     Protected Sub RadButton1_Click(sender As Object, e As EventArgs) Handles RadButton1.Click
-        Response.Redirect("~/administration/mailclient.aspx?Firmen=all")
+        Response.Redirect("~/Administration/MailClient.aspx?Firmen=all")
     End Sub
 End Class
