@@ -1,0 +1,256 @@
+Imports System.Data.SqlClient
+
+''' <summary>The admin's jobs (issues 12 and 13), driven over HTTP as user admin.</summary>
+Public Class AdminPagesTests
+    ReadOnly Src As String = Path.Combine(Root, "001_DraleLia", "src")
+
+    <Fact>
+    Public Sub Admin_creates_a_company()
+        Dim app = Admin("Administration/Firmen.aspx")
+
+        app.Submit(Nothing, "btnNeueFirma")
+
+        Dim nr = CInt(app.Url.Query.Split("="c)(1))
+        Assert.EndsWith("/Firmen/Firmendaten1.aspx", app.Url.AbsolutePath)
+        Assert.Equal("*** Neue Firma ***", Value("select namez1 from firma where firmanr = @p0", nr))
+        Sql("delete from firma where firmanr = @p0", nr)
+    End Sub
+
+    <Fact>
+    Public Sub Admin_mails_one_company()
+        Company(9201, "Zzz Einzeln")
+        Dim since = DateTime.UtcNow.AddSeconds(-1)
+        Dim app = Admin("Administration/MailClient.aspx?Firmanr=9201")
+        Assert.Contains("value=""firma9201@muster.example""", app.Html)
+
+        app.Submit(Nothing, "RadButton1")
+
+        Assert.Contains("E-Mail wurde zugestellt", app.Html)
+        Dim mail = MailsSince(since).Single(Function(m) m.Contains("To: firma9201@muster.example"))
+        Assert.Contains("Sehr geehrter Herr Muster", mail)
+        Assert.Contains("Benutzernamen firma9201", mail)
+    End Sub
+
+    <Fact>
+    Public Sub Admin_mails_all_companies_one_after_the_other()
+        Company(9202, "Zzz Reihe 1")
+        Company(9203, "Zzz Reihe 2")
+        Dim since = DateTime.UtcNow.AddSeconds(-1)
+        Dim app = Admin("Administration/MailClient.aspx?Firmen=all")
+        Dim first = Value("select top 1 email from firma where aktiv = 1 order by namez1, firmanr")
+        Assert.Contains("value=""" & first.ToString() & """", app.Html)
+
+        app.Submit(Fields("RadListBox1", "9202"), eventTarget:="RadListBox1")
+        Assert.Contains("value=""firma9202@muster.example""", app.Html)
+        app.Submit(Nothing, "RadButton1")
+
+        Assert.Single(MailsSince(since).Where(Function(m) m.Contains("To: firma9202@muster.example")))
+        Assert.Contains("value=""firma9203@muster.example""", app.Html)
+        Assert.Matches("<option value=""9203"" selected", app.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Admin_edits_the_option_text_as_RTF()
+        Dim app = Admin("Administration/OptionTextEditor.aspx")
+        Assert.True(File.Exists(Path.Combine(Src, "temp", "8.rtf")))
+
+        app.Submit(Fields("Editor1", Uri.EscapeDataString("<p>Neuer <b>Standardtext</b></p>")), eventTarget:="Editor1", eventArgument:="save")
+
+        Dim rtf = Value("select inhalt from optionen where optionnr = 8").ToString()
+        Assert.StartsWith("{\rtf1", rtf)
+        Assert.Contains("Neuer {\b Standardtext}", rtf)
+    End Sub
+
+    <Fact>
+    Public Sub Admin_edits_the_company_activation_text()
+        Dim old = Value("select inhalt from optionen where optionnr = 15")
+        Try
+            Sql("update optionen set inhalt = '<p>Alter Text</p>' where optionnr = 15")
+            Dim app = Admin("Administration/FirmenAktivierungText.aspx")
+            Assert.Contains("<p>Alter Text</p>", app.Html)
+
+            app.Submit(Fields("Editor1", Uri.EscapeDataString("<p>Bitte Daten pruefen.</p>")), eventTarget:="Editor1", eventArgument:="save")
+
+            Assert.Equal("<p>Bitte Daten pruefen.</p>", Value("select inhalt from optionen where optionnr = 15"))
+        Finally
+            Sql("update optionen set inhalt = @p0 where optionnr = 15", old)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Admin_runs_the_automatic_assignment()
+        Company(9210, "Zzz Zuteilung")
+        Sql("insert into firmaberuf (firmaberufnr, firmanr, berufnr, zeitnr, anzahl, klassenr, aktiv) values (9210, 9210, 12, 2, 1, 3, 1)")
+        Pupil(9210, 12)
+        Dim app = Admin("Administration/Zuteilung.aspx")
+
+        app.Submit(Nothing, "buttonSubmit")
+
+        Assert.Contains("Zuteilung erfolgreich durchgeführt.", app.Html)
+        Assert.Equal(9210, CInt(Value("select firmaberufnr from zuteilung where schuelerberufnr = 9210 and aktiv = 1")))
+    End Sub
+
+    <Fact>
+    Public Sub Admin_shows_a_report_chosen_in_the_tree()
+        Company(9211, "Zzz Report")
+        Dim app = Admin("Administration/Webreport.aspx")
+        Dim node = Text.RegularExpressions.Regex.Match(app.Html, "__doPostBack\(&#39;RadTreeView1&#39;,&#39;([0-9:]+)&#39;\)"">Firmenadressen<").Groups(1).Value
+
+        app.Submit(Nothing, eventTarget:="RadTreeView1", eventArgument:=node)
+
+        Assert.Equal("?Reportnr=6", app.Url.Query)
+        Assert.Contains("Firmenadressen.frx", app.Html)
+        Assert.Contains("firma9211@muster.example", app.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Admin_writes_a_document_in_the_editor()
+        Dim name = "Brief " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim app = Admin("Administration/Dokumente.aspx")
+        app.Submit(Fields("txtBezeichnung", name), "btnNeu")
+        Dim nr = CInt(Value("select eintragnr from web_dokumenttexte where bezeichnung = @p0", name))
+        Assert.Matches("<option value=""" & nr & """ selected", app.Html)
+
+        app.Submit(Fields("txtDokumenttitel", "Einladung", "Editor1", Uri.EscapeDataString("<p>Liebe <b>Eltern</b></p>")), eventTarget:="Editor1", eventArgument:="save")
+
+        Assert.Contains("Liebe {\b Eltern}", File.ReadAllText(Path.Combine(Src, "temp", nr & ".rtf")))
+        Assert.Contains("Liebe {\b Eltern}", Value("select rtf from web_dokumenttexte where eintragnr = @p0", nr).ToString())
+        Assert.Equal("Einladung", Value("select beschreibung from web_dokumenttexte where eintragnr = @p0", nr))
+    End Sub
+
+    <Fact>
+    Public Sub Admin_chooses_the_skin()
+        Try
+            Dim app = Admin("Administration/StyleManager.aspx")
+
+            app.Submit(Fields("RadComboBox1", "Vista"), "RadButton1")
+
+            Assert.Equal("Vista", Value("select inhalt from optionen where optionnr = 22"))
+            Assert.Contains("<option value=""Vista"" selected", app.Html)
+        Finally
+            Sql("update optionen set inhalt = 'Windows7' where optionnr = 22")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Admin_edits_the_stylesheet()
+        Dim css = Path.Combine(Src, "styles", "site.css")
+        Dim old = File.ReadAllText(css)
+        Try
+            Dim app = Admin("Administration/StyleSheetEditor.aspx")
+            Assert.Contains(".header {", app.Html)
+
+            app.Submit(Fields("Editor1", Uri.EscapeDataString(old & ".neu { color: red; }" & vbLf)), eventTarget:="Editor1", eventArgument:="save")
+
+            Assert.EndsWith(".neu { color: red; }" & vbLf, File.ReadAllText(css))
+        Finally
+            File.WriteAllText(css, old)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Deleting_data_needs_the_confirmation_box()
+        Company(9220, "Zzz Inaktiv")
+        Sql("update firma set aktiv = 0 where firmanr = 9220")
+        Sql("insert into firmaberuf (firmaberufnr, firmanr, berufnr, zeitnr, anzahl, klassenr, aktiv) values (9220, 9220, 12, 1, 1, 3, 1)")
+        Dim app = Admin("Administration/DelData.aspx")
+
+        app.Submit(Fields("cbboxInaktieBerufsbilder", "on"), "btnZusammenfassung")
+        Assert.Contains("Bestätigen Sie bitte die Mutation", app.Html)
+        Assert.True(Value("select aktiv from firmaberuf where firmaberufnr = 9220") = True)
+
+        app.Submit(Fields("cbboxInaktieBerufsbilder", "on", "cbboxDel", "on"), "btnZusammenfassung")
+        Assert.True(Value("select aktiv from firmaberuf where firmaberufnr = 9220") = False)
+        Assert.DoesNotContain("id=""cbboxDel"" type=""checkbox"" name=""cbboxDel"" checked", app.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Ticking_companies_ticks_their_contacts_and_offers()
+        Dim app = Admin("Administration/DelData.aspx")
+
+        app.Submit(Fields("cbboxFirmen", "on"), eventTarget:="cbboxFirmen")
+
+        Assert.Contains("name=""cbboxAnsprechpartner"" checked", app.Html)
+        Assert.Contains("name=""cbboxAngebot"" checked", app.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Template_and_test_pages_open()
+        Dim app = Admin("Template.aspx")
+        Assert.Contains("Angemeldet als admin", app.Html)
+
+        app.Get("test.aspx")
+        app.Submit(Nothing, "Button1")
+
+        Assert.Contains("Dialogbox.aspx", app.Html)
+    End Sub
+
+    ' --- rows and requests the tests start from ---
+
+    Private Shared Function Admin(path As String) As WebApp
+        Dim app As New WebApp()
+        app.Get("Default.aspx")
+        app.Submit(Fields("txtBenutzername", "admin", "txtPasswort", "admin"), "RadButton1")
+        app.Get(path)
+        Return app
+    End Function
+
+    ''' <summary>An active company nr named name with user "firma&lt;nr&gt;" and its mail address.</summary>
+    Private Shared Sub Company(nr As Integer, name As String)
+        Sql("delete from zuteilung where firmaberufnr in (select firmaberufnr from firmaberuf where firmanr = @p0)", nr)
+        Sql("delete from firmaberuf where firmanr = @p0", nr)
+        Sql("delete from firma where firmanr = @p0", nr)
+        Sql("delete from web_user where username = @p0", "firma" & nr)
+        Sql("insert into firma (firmanr, namez1, anrede, name, vorname, ort, email, aktiv, aktuell) values (@p0, @p1, 'Herr', 'Muster', 'Hans', 'Aarau', @p2, 1, 1)",
+            nr, name, "firma" & nr & "@muster.example")
+        Sql("insert into web_user (username, passwort, usertype, provisorisch, firmanr, lehrernr, aktiv, verifystring, email) values (@p0, 'geheim1', 2, 0, @p1, 0, 1, '', '')",
+            "firma" & nr, nr)
+    End Sub
+
+    ''' <summary>Class nr (level 2) with pupil nr and its first wish nr for profession beruf.</summary>
+    Private Shared Sub Pupil(nr As Integer, beruf As Integer)
+        Sql("delete from zuteilung where schuelerberufnr = @p0", nr)
+        Sql("delete from schuelerberuf where schuelerberufnr = @p0", nr)
+        Sql("delete from schueler where schuelernr = @p0", nr)
+        Sql("delete from klasse where klassenr = @p0", nr)
+        Sql("insert into klasse (klassenr, bezeichnung, lehrernr, schulhausnr, klassentyp, aktiv) values (@p0, 'Admin-Klasse', 0, 1, 2, 1)", nr)
+        Sql("insert into schueler (schuelernr, klassenr, klassentyp, name, vorname, aktiv) values (@p0, @p0, 2, 'Admin', 'Anna', 1)", nr)
+        Sql("insert into schuelerberuf (schuelerberufnr, schuelernr, berufnr, prioritaet, aktiv) values (@p0, @p0, @p1, 1, 1)", nr, beruf)
+    End Sub
+
+    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 2 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    Private Shared Function Connection() As SqlConnection
+        Dim running As New WebApp() ' the start command starts the database before the first row is written
+        Dim cs = New DraleLia.clsDatahandling().Connectionstring
+        Dim port = Environment.GetEnvironmentVariable("TDS_PORT")
+        Return New SqlConnection(If(String.IsNullOrEmpty(port), cs, cs.Replace(",14330;", "," & port & ";")))
+    End Function
+
+    ''' <summary>Runs a statement; values go in as @p0, @p1, ...</summary>
+    Private Shared Sub Sql(text As String, ParamArray values() As Object)
+        Using c = Connection(), cmd As New SqlCommand(text, c)
+            For i = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Private Shared Function Value(text As String, ParamArray values() As Object) As Object
+        Using c = Connection(), cmd As New SqlCommand(text, c)
+            For i = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            c.Open()
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+End Class
