@@ -230,7 +230,8 @@ Public Class AdminPagesTests
         Dim running As New WebApp() ' the start command starts the database before the first row is written
         Dim cs = New DraleLia.clsDatahandling().Connectionstring
         Dim port = Environment.GetEnvironmentVariable("TDS_PORT")
-        Return New SqlConnection(If(String.IsNullOrEmpty(port), cs, cs.Replace(",14330;", "," & port & ";")))
+        ' Unpooled: the start command restarts the stand-in, which ends connections pooled before.
+        Return New SqlConnection(If(String.IsNullOrEmpty(port), cs, cs.Replace(",14330;", "," & port & ";")) & ";Pooling=false")
     End Function
 
     ''' <summary>Runs a statement; values go in as @p0, @p1, ...</summary>
