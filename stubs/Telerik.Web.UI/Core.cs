@@ -34,6 +34,14 @@ namespace Telerik.Web.UI
             c.Page.ClientScript.RegisterStartupScript(typeof(Rad), c.UniqueID + "$" + js.GetHashCode(), js, true);
         }
         public static string Js(string s) => s == null ? "null" : HttpUtility.JavaScriptStringEncode(s, true);
+        public static bool TextArea(TextBox t, HtmlTextWriter w)
+        {
+            if (t.TextMode != TextBoxMode.MultiLine) return false;
+            t.RenderBeginTag(w);
+            w.InnerWriter.Write("\r\n" + HttpUtility.HtmlEncode(t.Text));
+            t.RenderEndTag(w);
+            return true;
+        }
         public static string Js(int? i) => i.HasValue ? i.Value.ToString() : "null";
     }
 
@@ -127,6 +135,13 @@ namespace Telerik.Web.UI
             if (!string.IsNullOrEmpty(EmptyMessage)) w.AddAttribute("placeholder", EmptyMessage);
             base.AddAttributesToRender(w);
         }
+        protected override void Render(HtmlTextWriter w) { if (!Rad.TextArea(this, w)) base.Render(w); }
+    }
+
+    /// <summary>A text box whose multi-line text renders without the writer's indentation (Mono puts tabs into the value).</summary>
+    internal class PlainTextBox : TextBox
+    {
+        protected override void Render(HtmlTextWriter w) { if (!Rad.TextArea(this, w)) base.Render(w); }
     }
 
     /// <summary>A submit button; with AutoPostBack=False only its client handler runs.</summary>
@@ -145,6 +160,13 @@ namespace Telerik.Web.UI
             if (!AutoPostBack) { js += "return false;"; UseSubmitBehavior = false; }
             if (js != "") OnClientClick = js + OnClientClick;
             base.AddAttributesToRender(w);
+        }
+        // Mono's HtmlForm ignores DefaultButton, so the button itself answers Enter in the form.
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            string d = Page?.Form?.DefaultButton;
+            if (!string.IsNullOrEmpty(d) && (d == UniqueID || d == ID)) Rad.Startup(this, "$rad.defbtn(" + Rad.Js(Page.Form.ClientID) + "," + Rad.Js(ClientID) + ");");
         }
     }
 
@@ -204,7 +226,6 @@ namespace Telerik.Web.UI
     public class RadWindow : WebControl
     {
         public RadWindow() : base(HtmlTextWriterTag.Div) { }
-        internal Control Host;
         public string Skin { get; set; }
         public string NavigateUrl { get => (string)ViewState["url"] ?? ""; set => ViewState["url"] = value; }
         public bool VisibleOnPageLoad { get => (bool)(ViewState["vpl"] ?? false); set => ViewState["vpl"] = value; }
