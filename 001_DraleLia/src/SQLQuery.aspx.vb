@@ -11,6 +11,7 @@ Public Class SQLQuery
 
     Private Sub RadGrid1_NeedDataSource(sender As Object, e As Telerik.Web.UI.GridNeedDataSourceEventArgs) Handles RadGrid1.NeedDataSource
         Try
+            Label1.Text = ""
             Dim clsD As New clsDatahandling
             Dim DS As New DataSet
             DS = clsD.Get_Tabledata(RadTextBox1.Text, False, True)
