@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports System.Text.RegularExpressions
 
 ''' <summary>The admin's jobs (issues 12 and 13), driven over HTTP as user admin.</summary>
 Public Class AdminPagesTests
@@ -94,7 +95,7 @@ Public Class AdminPagesTests
     Public Sub Admin_shows_a_report_chosen_in_the_tree()
         Company(9211, "Zzz Report")
         Dim app = Admin("Administration/Webreport.aspx")
-        Dim node = Text.RegularExpressions.Regex.Match(app.Html, "__doPostBack\(&#39;RadTreeView1&#39;,&#39;([0-9:]+)&#39;\)"">Firmenadressen<").Groups(1).Value
+        Dim node = Regex.Match(app.Html, "__doPostBack\(&#39;RadTreeView1&#39;,&#39;([0-9:]+)&#39;\)"">Firmenadressen<").Groups(1).Value
 
         app.Submit(Nothing, eventTarget:="RadTreeView1", eventArgument:=node)
 
@@ -185,6 +186,149 @@ Public Class AdminPagesTests
         Assert.Contains("Dialogbox.aspx", app.Html)
     End Sub
 
+    <Fact>
+    Public Sub Admin_deactivates_a_company_in_the_list()
+        Company(9230, "Zzz Liste")
+        Dim app = Admin("Administration/Firmen.aspx")
+        Assert.Contains("Firmendaten1.aspx?Firmanr=9230", app.Html)
+
+        ClickInRow(app, "Zzz Liste", "Bearbeiten")
+        ClickInRow(app, "Zzz Liste", "Speichern", Fields(Editor(app, 6), ""))
+
+        Assert.True(Value("select aktiv from firma where firmanr = 9230") = False)
+        Assert.True(Value("select aktuell from firma where firmanr = 9230") = True)
+    End Sub
+
+    <Fact>
+    Public Sub Admin_edits_a_mail_text()
+        Dim old = Value("select betreff from web_mailtexte where nreintrag = 4")
+        Try
+            Dim app = Admin("Administration/Mailtexte.aspx")
+            ClickInRow(app, "Mail an Firmen", "Bearbeiten")
+
+            app.Submit(Fields(Editor(app, 0), "Einladung zum Parcours"), eventTarget:=Link(app.Html, "Speichern"))
+
+            Assert.Equal("Einladung zum Parcours", Value("select betreff from web_mailtexte where nreintrag = 4"))
+            Assert.Contains("[Anrede]", Value("select inhalt from web_mailtexte where nreintrag = 4").ToString())
+        Finally
+            Sql("update web_mailtexte set betreff = @p0 where nreintrag = 4", old)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Admin_edits_an_option()
+        Try
+            Dim app = Admin("Administration/Optionen.aspx")
+            ClickInRow(app, "Lehrpersonen (URL)", "Bearbeiten")
+
+            app.Submit(Fields(Editor(app, 0), "http://schule.example/info"), eventTarget:=Link(app.Html, "Speichern"))
+
+            Assert.Equal("http://schule.example/info", Value("select inhalt from optionen where optionnr = 17"))
+        Finally
+            Sql("update optionen set inhalt = '' where optionnr = 17")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Admin_adds_a_profession_and_a_school_building()
+        Sql("delete from beruf where bezeichnung = 'Testberuf/in'")
+        Sql("delete from schulhaus where bezeichnung = 'Schulhaus Test'")
+        Dim app = Admin("Administration/Berufsverwaltung.aspx")
+        app.Submit(Nothing, eventTarget:=Link(app.Html, "Neuer Eintrag"))
+        app.Submit(Fields(Editor(app, 0), "Testberuf/in", Editor(app, 1), "3", Editor(app, 2), "4"), eventTarget:=Link(app.Html, "Einfügen"))
+        app.Get("Administration/Schulhaus.aspx")
+        app.Submit(Nothing, eventTarget:=Link(app.Html, "Neuer Eintrag"))
+        app.Submit(Fields(Editor(app, 0), "Schulhaus Test"), eventTarget:=Link(app.Html, "Einfügen"))
+
+        Assert.Equal(1, CInt(Value("select count(*) from beruf where bezeichnung = 'Testberuf/in' and klassenr = 3 and lehrjahre = 4 and aktiv = 1")))
+        Assert.Equal(1, CInt(Value("select count(*) from schulhaus where bezeichnung = 'Schulhaus Test' and aktiv = 1")))
+        Sql("delete from beruf where bezeichnung = 'Testberuf/in'")
+        Sql("delete from schulhaus where bezeichnung = 'Schulhaus Test'")
+    End Sub
+
+    <Fact>
+    Public Sub Admin_adds_a_user_who_can_log_in()
+        Sql("delete from web_user where username = 'sekretariat'")
+        Dim app = Admin("Administration/Userverwaltung.aspx")
+        app.Submit(Nothing, eventTarget:=Link(app.Html, "Neuer Eintrag"))
+
+        app.Submit(Fields(Editor(app, 0), "sekretariat", Editor(app, 1), "geheim9", Editor(app, 2), "sek@schule.example", Editor(app, 3), "1"), eventTarget:=Link(app.Html, "Einfügen"))
+        app.Get("Default.aspx?fnkt=Logout")
+        app.Get("Default.aspx")
+        app.Submit(Fields("txtBenutzername", "sekretariat", "txtPasswort", "geheim9"), "RadButton1")
+
+        Assert.Contains("Angemeldet als sekretariat", app.Html)
+        Assert.Contains("Administration/DelData.aspx", app.Html)
+        Sql("delete from web_user where username = 'sekretariat'")
+    End Sub
+
+    <Fact>
+    Public Sub Admin_adds_a_menu_row_and_sees_it_in_the_menu()
+        Sql("delete from web_menu where text = 'Testseite'")
+        Dim app = Admin("Administration/WebMenu.aspx")
+        app.Submit(Nothing, eventTarget:=Link(app.Html, "Neuer Eintrag"))
+
+        app.Submit(Fields(Editor(app, 0), "Testseite", Editor(app, 2), "Zum Testen", Editor(app, 3), "~/Template.aspx", Editor(app, 4), "103", Editor(app, 6), "49"), eventTarget:=Link(app.Html, "Einfügen"))
+        app.Get("Default.aspx")
+
+        Assert.Contains("<a class=""rmLink"" href=""/Template.aspx"" title=""Zum Testen"">Testseite</a>", app.Html)
+        Sql("delete from web_menu where text = 'Testseite'")
+    End Sub
+
+    <Fact>
+    Public Sub Admin_defines_a_report_and_shows_it()
+        Sql("delete from web_report where bezeichnung = 'Berufsliste'")
+        Dim app = Admin("Administration/Report_Definition.aspx")
+        app.Submit(Nothing, eventTarget:=Link(app.Html, "Neuer Eintrag"))
+
+        app.Submit(Fields(Editor(app, 0), "1", Editor(app, 1), "Berufsliste", Editor(app, 3), "SQL", Editor(app, 4), "select bezeichnung from beruf where berufnr = 7", Editor(app, 5), "Berufe.frx"), eventTarget:=Link(app.Html, "Einfügen"))
+        app.Get("Administration/Webreport.aspx?Reportnr=" & Value("select id from web_report where bezeichnung = 'Berufsliste'").ToString())
+
+        Assert.Contains("Berufe.frx", app.Html)
+        Assert.Contains("Informatiker/in", app.Html)
+        Sql("delete from web_report where bezeichnung = 'Berufsliste'")
+    End Sub
+
+    <Fact>
+    Public Sub Admin_runs_an_SQL_query_and_sees_its_rows_or_its_error()
+        Dim app = Admin("Administration/SQLQuery.aspx")
+
+        app.Submit(Fields("RadTextBox1", "select gibtsnicht from beruf"), "RadButton1")
+        Assert.Matches("<span id=""Label1""[^>]*>[^<]*gibtsnicht", app.Html)
+        app.Submit(Fields("RadTextBox1", "select berufnr, bezeichnung from beruf where berufnr = 7"), "RadButton1")
+
+        Assert.Contains("<td>Informatiker/in</td>", app.Html)
+        Assert.Matches("<span id=""Label1""[^>]*></span>", app.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Admin_assigns_a_wish_to_a_free_place_by_hand()
+        Company(9240, "Zzz Von Hand")
+        Sql("insert into firmaberuf (firmaberufnr, firmanr, berufnr, zeitnr, anzahl, klassenr, aktiv) values (9240, 9240, 11, 3, 1, 3, 1)")
+        Pupil(9240, 11)
+        Dim app = PupilPage(9240)
+        app.Submit(Fields("RadGridSchuelerberuf", "0"), eventTarget:="RadGridSchuelerberuf", eventArgument:="RowClick$0")
+        Dim free = app.Html.Substring(app.Html.IndexOf("id=""RadGridFreiePlaetze"""))
+        Dim row = Regex.Match(free, "<tr data-index=""(\d+)""[^>]*>\s*<td>Zzz Von Hand<").Groups(1).Value
+
+        app.Submit(Fields("radGridClickedRowIndex", row, "SchuelerBeruf", "0"), eventTarget:="RadMenu1", eventArgument:="0")
+
+        Assert.Equal(9240, CInt(Value("select firmaberufnr from zuteilung where schuelerberufnr = 9240 and aktiv = 1")))
+        Dim assigned = app.Html.Substring(app.Html.IndexOf("id=""RadGridZuteilung"""))
+        Assert.Contains("<td>Zzz Von Hand</td>", assigned.Substring(0, assigned.IndexOf("</table>")))
+    End Sub
+
+    <Fact>
+    Public Sub A_wish_with_an_unknown_profession_number_is_refused()
+        Pupil(9241, 11)
+        Dim app = PupilPage(9241)
+
+        app.Submit(Fields("txtBerufnr", "999"), "btnInsertBeruf")
+
+        Assert.Contains("Dialogbox.aspx?type=1", app.Html)
+        Assert.Equal(1, CInt(Value("select count(*) from schuelerberuf where schuelernr = 9241")))
+    End Sub
+
     ' --- rows and requests the tests start from ---
 
     Private Shared Function Admin(path As String) As WebApp
@@ -192,6 +336,14 @@ Public Class AdminPagesTests
         app.Get("Default.aspx")
         app.Submit(Fields("txtBenutzername", "admin", "txtPasswort", "admin"), "RadButton1")
         app.Get(path)
+        Return app
+    End Function
+
+    ''' <summary>SchuelerAdmin with class nr chosen and its pupil nr selected.</summary>
+    Private Shared Function PupilPage(nr As Integer) As WebApp
+        Dim app = Admin("Administration/SchuelerAdmin.aspx")
+        app.Submit(Fields("RadComboBox1", nr.ToString()), eventTarget:="RadComboBox1")
+        app.Submit(Fields("RadListBox1", nr.ToString()), eventTarget:="RadListBox1")
         Return app
     End Function
 
@@ -217,6 +369,23 @@ Public Class AdminPagesTests
         Sql("insert into schueler (schuelernr, klassenr, klassentyp, name, vorname, aktiv) values (@p0, @p0, 2, 'Admin', 'Anna', 1)", nr)
         Sql("insert into schuelerberuf (schuelerberufnr, schuelernr, berufnr, prioritaet, aktiv) values (@p0, @p0, @p1, 1, 1)", nr, beruf)
     End Sub
+
+    ''' <summary>The postback target of the link with this text.</summary>
+    Private Shared Function Link(html As String, linkText As String) As String
+        Return Regex.Match(html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)""[^>]*>" & linkText & "<").Groups(1).Value
+    End Function
+
+    ''' <summary>Clicks the link in the grid row that shows rowText.</summary>
+    Private Shared Sub ClickInRow(app As WebApp, rowText As String, linkText As String, Optional fields As Dictionary(Of String, String) = Nothing)
+        Dim row = Regex.Matches(app.Html, "<tr data-index.*?</tr>", RegexOptions.Singleline).
+            Cast(Of Match)().First(Function(m) m.Value.Contains(rowText)).Value
+        app.Submit(fields, eventTarget:=Link(row, linkText))
+    End Sub
+
+    ''' <summary>The field name of the grid's k-th editor in its open edit or insert form.</summary>
+    Private Shared Function Editor(app As WebApp, k As Integer) As String
+        Return Regex.Match(app.Html, "name=""(RadGrid1\$ctl\d+\$ed" & k & ")""").Groups(1).Value
+    End Function
 
     Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
         Dim d As New Dictionary(Of String, String)
