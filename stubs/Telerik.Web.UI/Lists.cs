@@ -139,7 +139,7 @@ namespace Telerik.Web.UI
             string v = values[postDataKey];
             oldText = SelectedItem?.Text; oldValue = SelectedValue;
             int i = Items.FindIndex(x => x.Value == v);
-            if (i < 0 || i == FirstSelected) return false;
+            if (i < 0 || i == SelectedIndex) return false;
             SelectedIndex = i;
             return true;
         }

@@ -16,7 +16,7 @@
     <h2>Dokumente</h2>
     <p>Dokument<br />
       <telerik:RadComboBox ID="RadComboBox1" runat="server" DataSourceID="SqlDataSource1" DataTextField="Bezeichnung"
-          DataValueField="EintragNr" AutoPostBack="True" Width="300px" SelectedIndex="0" /></p>
+          DataValueField="EintragNr" AutoPostBack="True" Width="300px" /></p>
     <p>Neues Dokument<br />
       <telerik:RadTextBox ID="txtBezeichnung" runat="server" Width="300px" />
       <telerik:RadButton ID="btnNeu" runat="server" Text="Anlegen" /></p>

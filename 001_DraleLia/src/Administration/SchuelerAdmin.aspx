@@ -35,7 +35,7 @@
         Lehrperson <telerik:RadTextBox ID="RadTextBox1" runat="server" ReadOnly="true" /></p>
       <p>Schüler suchen<br />
         <telerik:RadComboBox ID="RadComboBox2" runat="server" DataSourceID="SqlDataSource4" DataTextField="Schuelername"
-            DataValueField="Schuelernr" AutoPostBack="true" Width="300px" SelectedIndex="0" /></p>
+            DataValueField="Schuelernr" AutoPostBack="true" Width="300px" /></p>
       <p>Schüler<br />
         <telerik:RadListBox ID="RadListBox1" runat="server" DataSourceID="SqlDataSource2" DataTextField="Schuelername"
             DataValueField="Schuelernr" AutoPostBack="true" Height="300px" Width="250px" /></p>
@@ -63,7 +63,7 @@
       <h2>Berufswünsche</h2>
       <p><asp:Label ID="Label1" runat="server" Text="Beruf" /><br />
         <telerik:RadComboBox ID="cbBeruf" runat="server" DataSourceID="SqlDataSource3" DataTextField="Bezeichnung"
-            DataValueField="Berufnr" AutoPostBack="true" Width="300px" SelectedIndex="0" /></p>
+            DataValueField="Berufnr" AutoPostBack="true" Width="300px" /></p>
       <p><asp:Label ID="Label2" runat="server" Text="oder Berufsnummer" /><br />
         <telerik:RadTextBox ID="txtBerufnr" runat="server" Width="60px" />
         <telerik:RadButton ID="btnInsertBeruf" runat="server" Text="Beruf hinzufügen" /></p>
