@@ -95,11 +95,14 @@ namespace Telerik.Web.UI
 
         protected virtual void OnItemDataBound(TItem item) { }
         protected virtual bool KeepSelection => false;
+        // A rebind that RequiresDataBinding asks for (e.g. a ControlParameter changed at LoadComplete) keeps the selected value.
+        bool rebinding;
+        protected override void EnsureDataBound() { rebinding = true; try { base.EnsureDataBound(); } finally { rebinding = false; } }
 
         protected override void PerformDataBinding(IEnumerable data)
         {
             base.PerformDataBinding(data);
-            string keep = KeepSelection && FirstSelected >= 0 ? SelectedValue : null;
+            string keep = (KeepSelection || rebinding) && FirstSelected >= 0 ? SelectedValue : null;
             if (!AppendDataBoundItems) Items.Clear();
             foreach (var i in Items) i.Selected = false;
             if (data != null)

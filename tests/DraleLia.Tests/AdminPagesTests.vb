@@ -346,7 +346,6 @@ Public Class AdminPagesTests
     Private Shared Function PupilPage(nr As Integer) As WebApp
         Dim app = Admin("Administration/SchuelerAdmin.aspx")
         app.Submit(Fields("RadComboBox1", nr.ToString()), eventTarget:="RadComboBox1")
-        app.Submit(Fields("RadListBox1", nr.ToString()), eventTarget:="RadListBox1")
         Return app
     End Function
 
