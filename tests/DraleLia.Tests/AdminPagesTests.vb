@@ -293,6 +293,21 @@ Public Class AdminPagesTests
     End Sub
 
     <Fact>
+    Public Sub Admin_uploads_a_report_file_and_defines_its_report()
+        Dim name = "Upload" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".frx"
+        Dim app = Admin("Administration/Report_Definition.aspx")
+
+        app.Submit(Nothing, "btnUppload", upload:=("FileUpload1", name, "<Report ReportInfo.Name=""Hochgeladen""/>"))
+        app.Submit(Nothing, eventTarget:=Link(app.Html, "Neuer Eintrag"))
+        app.Submit(Fields(Editor(app, 1), name, Editor(app, 5), name), eventTarget:=Link(app.Html, "Einfügen"))
+
+        Assert.Equal("<Report ReportInfo.Name=""Hochgeladen""/>", File.ReadAllText(Path.Combine(Src, "Reporting", name)))
+        Assert.Equal("0|f|SQL|" & name & "|-1|t", Value("select concat_ws('|', parentid, folder, sqltype, reportdatei, dokumentnr, aktiv) from web_report where bezeichnung = @p0", name))
+        Sql("delete from web_report where bezeichnung = @p0", name)
+        File.Delete(Path.Combine(Src, "Reporting", name))
+    End Sub
+
+    <Fact>
     Public Sub Admin_runs_an_SQL_query_and_sees_its_rows_or_its_error()
         Dim app = Admin("Administration/SQLQuery.aspx")
 

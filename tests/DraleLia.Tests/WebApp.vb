@@ -37,9 +37,11 @@ Public Class WebApp
         Return Send(New Uri(New Uri(BaseUrl), path), Nothing)
     End Function
 
-    ''' <summary>Posts the page's form back with its view state and fields; names match the whole name or its last part after "$".</summary>
+    ''' <summary>Posts the page's form back with its view state and fields; names match the whole name or its last part after "$".
+    ''' With upload the form goes as multipart/form-data, carrying Content as the file Name in the file field Field.</summary>
     Public Function Submit(Optional fields As Dictionary(Of String, String) = Nothing, Optional button As String = Nothing,
-                           Optional eventTarget As String = Nothing, Optional eventArgument As String = "") As String
+                           Optional eventTarget As String = Nothing, Optional eventArgument As String = "",
+                           Optional upload As (Field As String, Name As String, Content As String) = Nothing) As String
         Dim values As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Html, "<input\b[^>]*>", RegexOptions.IgnoreCase)
             Dim name = Attr(m.Value, "name"), type = If(Attr(m.Value, "type"), "text").ToLower()
@@ -73,6 +75,13 @@ Public Class WebApp
         End If
         Dim form = Regex.Match(Html, "<form\b[^>]*>", RegexOptions.IgnoreCase).Value
         Dim action = WebUtility.HtmlDecode(If(Attr(form, "action"), Url.PathAndQuery))
+        If upload.Field IsNot Nothing Then
+            Dim boundary = Guid.NewGuid().ToString("N"), field = FieldName(upload.Field, values.Keys)
+            values.Remove(field)
+            Dim parts = values.Select(Function(v) "--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & v.Key & """" & vbCrLf & vbCrLf & v.Value & vbCrLf)
+            Return Send(New Uri(Url, action), String.Concat(parts) & "--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & field & """; filename=""" & upload.Name & """" & vbCrLf &
+                        "Content-Type: application/octet-stream" & vbCrLf & vbCrLf & upload.Content & vbCrLf & "--" & boundary & "--" & vbCrLf, "multipart/form-data; boundary=" & boundary)
+        End If
         Dim body = String.Join("&", values.Select(Function(v) Uri.EscapeDataString(v.Key) & "=" & Uri.EscapeDataString(If(v.Value, ""))))
         Return Send(New Uri(Url, action), body)
     End Function
@@ -98,13 +107,13 @@ Public Class WebApp
         Return WebUtility.HtmlDecode(If(m.Groups(2).Success, m.Groups(2).Value, m.Groups(3).Value))
     End Function
 
-    Private Function Send(target As Uri, body As String) As String
+    Private Function Send(target As Uri, body As String, Optional contentType As String = "application/x-www-form-urlencoded") As String
         Dim request = CType(WebRequest.Create(target), HttpWebRequest)
         request.CookieContainer = cookies
         request.Timeout = 120000
         If body IsNot Nothing Then
             request.Method = "POST"
-            request.ContentType = "application/x-www-form-urlencoded"
+            request.ContentType = contentType
             Dim bytes = Encoding.UTF8.GetBytes(body)
             Using s = request.GetRequestStream() : s.Write(bytes, 0, bytes.Length) : End Using
         End If
