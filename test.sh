@@ -12,10 +12,17 @@ start_mail
 start_pg
 start_tds
 start_web
-xunit="$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)"
+xunit="$(dirname "$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)")"
+# DraleLia.Tests run in the runner's own AppDomain (unloading it hung Mono now and then), with the
+# test's App.config as the runner's config: a copy of the runner beside the tests.
+vb=tests/DraleLia.Tests/bin/Debug/net48
+cp "$xunit"/xunit.console.exe "$xunit"/xunit.runner.*.dll "$vb"/
+cp "$vb"/DraleLia.Tests.dll.config "$vb"/xunit.console.exe.config
 set +e
-mono "$xunit" tests/DraleLia.Tests/bin/Debug/net48/DraleLia.Tests.dll \
-              tests/RTE.Tests/bin/Debug/net48/RTE.Tests.dll -noshadow | tee "$RUN_DIR/xunit.log"
+timeout 1800 mono "$vb"/xunit.console.exe "$vb"/DraleLia.Tests.dll -noshadow -noappdomain | tee "$RUN_DIR/xunit.log"
 status=${PIPESTATUS[0]}
-awk '/GRAND TOTAL:/ { print "tests: " $3-$4-$5-$6 " passed, " $4+$5 " failed, " $6 " skipped" }' "$RUN_DIR/xunit.log"
+timeout 1800 mono "$xunit"/xunit.console.exe tests/RTE.Tests/bin/Debug/net48/RTE.Tests.dll -noshadow | tee -a "$RUN_DIR/xunit.log"
+[ "${PIPESTATUS[0]}" = 0 ] || status=1
+awk -F'[:,]' '/Total:/ { t += $2; f += $4 + $6; s += $8 }
+  END { print "tests: " t - f - s " passed, " f " failed, " s " skipped" }' "$RUN_DIR/xunit.log"
 exit $status
