@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
 
 ''' <summary>The admin's jobs (issues 12 and 13), driven over HTTP as user admin.</summary>
@@ -404,40 +403,4 @@ Public Class AdminPagesTests
         Return Regex.Match(app.Html, "name=""(RadGrid1\$ctl\d+\$ed" & k & ")""").Groups(1).Value
     End Function
 
-    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 2 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
-    Private Shared Function Connection() As SqlConnection
-        Dim running As New WebApp() ' the start command starts the database before the first row is written
-        Dim cs = New DraleLia.clsDatahandling().Connectionstring
-        Dim port = Environment.GetEnvironmentVariable("TDS_PORT")
-        ' Unpooled: the start command restarts the stand-in, which ends connections pooled before.
-        Return New SqlConnection(If(String.IsNullOrEmpty(port), cs, cs.Replace(",14330;", "," & port & ";")) & ";Pooling=false")
-    End Function
-
-    ''' <summary>Runs a statement; values go in as @p0, @p1, ...</summary>
-    Private Shared Sub Sql(text As String, ParamArray values() As Object)
-        Using c = Connection(), cmd As New SqlCommand(text, c)
-            For i = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            c.Open()
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
-    Private Shared Function Value(text As String, ParamArray values() As Object) As Object
-        Using c = Connection(), cmd As New SqlCommand(text, c)
-            For i = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            c.Open()
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
 End Class
