@@ -250,6 +250,9 @@ Public Class SchuelerAdmin
         txtBerufnr.Text = ""
     End Sub
     Protected Sub RadComboBox2_SelectedIndexChanged(sender As Object, e As RadComboBoxSelectedIndexChangedEventArgs) Handles RadComboBox2.SelectedIndexChanged
-        RadListBox1.SelectedValue = RadComboBox2.SelectedValue
+        chkAlleSchuler.Checked = True
+        Refresh_RadListBox1()
+        Call selectentry(RadComboBox2.SelectedValue)
+        Call refresh_data(RadComboBox2.SelectedValue)
     End Sub
 End Class

@@ -41,6 +41,7 @@ Public Class NewPasswordBestaetigung
             If (Typ.Rows(0).Item("Lehrernr") > 0) Then
                 Session.Item("Lehrer") = Typ.Rows(0).Item("Lehrernr")
                 Session.Item("Menuhandler") = 3
+                Response.Redirect("~/Lehrer/Stammdaten.aspx")
             End If
 
         End If

@@ -54,14 +54,14 @@ namespace RTE
 
 		/// <summary>
 		/// Rejects any path whose normalised form does not start with the area's physical root, so
-		/// names with ".." cannot leave it. The comparison ignores case. The original, unnormalised
+		/// names with ".." cannot leave it. The comparison is case-sensitive. The original, unnormalised
 		/// path is returned.
 		/// </summary>
 		private string CheckZonePath(FolderID folderid, string path)
 		{
 			string root = Path.GetFullPath(GetZonePhyPath(folderid.ZoneID));
 			string full = Path.GetFullPath(path);
-			if(!full.StartsWith(root, StringComparison.OrdinalIgnoreCase))
+			if(!full.StartsWith(root, StringComparison.Ordinal))
 				throw new Exception("Invalid path");
 			return path;
 		}

@@ -5,6 +5,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Collections.Specialized;
 using System.ComponentModel;
+using System.Globalization;
 using System.Linq;
 using System.Web;
 using System.Web.UI;
@@ -72,7 +73,7 @@ namespace Telerik.Web.UI
             var t = new TextBox(); t.ApplyStyle(NumericTextBoxStyle); t.Attributes["inputmode"] = "decimal";
             return t;
         }
-        internal override object GetValue() => Text.Trim() == "" ? null : (object)Text.Trim();
+        internal override object GetValue() => double.TryParse(Text.Trim(), NumberStyles.Number, CultureInfo.CurrentCulture, out _) ? (object)Text.Trim() : null;
     }
     public class GridDateTimeColumnEditor : GridTextColumnEditor
     {

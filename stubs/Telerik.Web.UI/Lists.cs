@@ -205,7 +205,7 @@ namespace Telerik.Web.UI
         protected override void LoadViewState(object state) { var p = (Pair)state; base.LoadViewState(p.First); custom = (string)p.Second; }
         public override bool LoadPostData(string key, NameValueCollection values)
         {
-            if (!AllowCustomText) return base.LoadPostData(key, values);
+            if (!AllowCustomText) { custom = null; return base.LoadPostData(key, values); }
             if (!IsEnabled || values[key] == null) return false;
             string old = Text, v = values[key];
             oldText = old; oldValue = SelectedValue;

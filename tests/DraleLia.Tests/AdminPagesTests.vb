@@ -13,6 +13,8 @@ Public Class AdminPagesTests
         Dim nr = CInt(app.Url.Query.Split("="c)(1))
         Assert.EndsWith("/Firmen/Firmendaten1.aspx", app.Url.AbsolutePath, StringComparison.OrdinalIgnoreCase)
         Assert.Equal("*** Neue Firma ***", Value("select namez1 from firma where firmanr = @p0", nr))
+        app.Submit(Fields("txtNameZ1", "Neu AG", "txtStrasse", "Weg 1", "txtPLZ", "5000", "txtOrt", "Aarau", "txtEmail", "neu@muster.example", "txtAnredea", "Frau"), "btnSave")
+        Assert.Equal("Frau", Value("select anrede from firma where firmanr = @p0", nr))
         Sql("delete from firma where firmanr = @p0", nr)
     End Sub
 
@@ -244,6 +246,10 @@ Public Class AdminPagesTests
 
         Assert.Equal(1, CInt(Value("select count(*) from beruf where bezeichnung = 'Testberuf/in' and klassenr = 3 and lehrjahre = 4 and aktiv = 1")))
         Assert.Equal(1, CInt(Value("select count(*) from schulhaus where bezeichnung = 'Schulhaus Test' and aktiv = 1")))
+        Assert.Contains("Schulhaus Test", New WebApp().Get("Lehrer/LehrerRegister.aspx"))
+        ClickInRow(app, "Schulhaus Test", "Bearbeiten")
+        ClickInRow(app, "Schulhaus Test", "Speichern", Fields(Editor(app, 3), ""))
+        Assert.DoesNotContain("Schulhaus Test", New WebApp().Get("Lehrer/LehrerRegister.aspx"))
         Sql("delete from beruf where bezeichnung = 'Testberuf/in'")
         Sql("delete from schulhaus where bezeichnung = 'Schulhaus Test'")
     End Sub
@@ -270,7 +276,7 @@ Public Class AdminPagesTests
         Dim app = Admin("Administration/WebMenu.aspx")
         app.Submit(Nothing, eventTarget:=Link(app.Html, "Neuer Eintrag"))
 
-        app.Submit(Fields(Editor(app, 0), "Testseite", Editor(app, 2), "Zum Testen", Editor(app, 3), "~/Template.aspx", Editor(app, 4), "103", Editor(app, 6), "49"), eventTarget:=Link(app.Html, "Einfügen"))
+        app.Submit(Fields(Editor(app, 0), "Testseite", Editor(app, 2), "Zum Testen", Editor(app, 3), "~/Template.aspx", Editor(app, 4), "103", Editor(app, 5), "neun", Editor(app, 6), "49"), eventTarget:=Link(app.Html, "Einfügen"))
         app.Get("Default.aspx")
 
         Assert.Contains("<a class=""rmLink"" href=""/Template.aspx"" title=""Zum Testen"">Testseite</a>", app.Html)
@@ -333,6 +339,20 @@ Public Class AdminPagesTests
         Assert.Equal(9240, CInt(Value("select firmaberufnr from zuteilung where schuelerberufnr = 9240 and aktiv = 1")))
         Dim assigned = app.Html.Substring(app.Html.IndexOf("id=""RadGridZuteilung"""))
         Assert.Contains("<td>Zzz Von Hand</td>", assigned.Substring(0, assigned.IndexOf("</table>")))
+    End Sub
+
+    <Fact>
+    Public Sub Admin_finds_a_pupil_of_another_class_and_saves_him_unchanged()
+        Pupil(9242, 11)
+        Sql("update schueler set name = 'Zeller' where schuelernr = 9242") ' the search lists the first pupil as chosen
+        Dim app = Admin("Administration/SchuelerAdmin.aspx")
+
+        app.Submit(Fields("RadComboBox2", "9242"), eventTarget:="RadComboBox2")
+        Assert.Contains("value=""Zeller"" name=""txtname""", app.Html)
+        app.Submit(Nothing, "RadButton1")
+
+        Assert.Equal("Zeller", Value("select name from schueler where schuelernr = 9242"))
+        Assert.Equal(9242, CInt(Value("select klassenr from schueler where schuelernr = 9242")))
     End Sub
 
     <Fact>

@@ -66,6 +66,7 @@ Public Class RegistrationTests
         web.Submit(Fields("txtBenutzername", user, "txtEmail", address, "RadCaptcha1_code", web.CaptchaCode()), "RadButton1")
         Assert.Contains("Passwort: geheim1", MailTo(address, since))
         web.Submit(Fields("txtBenutzername", user, "txtPasswort", "geheim1"), "RadButton1")
+        Assert.Equal("/lehrer/stammdaten.aspx", web.Url.AbsolutePath.ToLower())
 
         web.Get("User/KontoInformationen.aspx")
         web.Submit(Fields("txtBenutzername", user & "x", "txtPasswort", "neues1", "txtPasswort1", "neues1",

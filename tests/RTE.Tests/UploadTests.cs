@@ -73,8 +73,10 @@ public class FileBrowserTests : IDisposable
 		Directory.CreateDirectory(Path.Combine(docs, "_thumbnails"));
 		File.WriteAllText(Path.Combine(docs, "a.txt"), "Text");
 		File.WriteAllText(Path.Combine(docs, "c.jpg"), "Bild");
+		Directory.CreateDirectory(Path.Combine(_web.Root, "DOCS"));
+		File.WriteAllText(Path.Combine(_web.Root, "DOCS", "x.txt"), "Nachbar");
 
-		Assert.Equal("sub/ a.txt \nsub/ b.txt \nsub/ \nNot allowed to delete folders", _web.Send("GET", "test.axd", "job=files"));
+		Assert.Equal("sub/ a.txt \nsub/ b.txt \nsub/ \nNot allowed to delete folders\nInvalid path", _web.Send("GET", "test.axd", "job=files"));
 		Assert.True(Directory.Exists(Path.Combine(docs, "sub")));
 		Assert.True(File.Exists(Path.Combine(docs, "c.jpg")));
 	}

@@ -123,12 +123,13 @@ public class TestHandler : IHttpHandler
 	}
 	/// <summary>
 	/// Storage "docs" of ~/files.config: lists, renames a.txt, deletes it, and tries to delete a
-	/// folder, which the configuration does not allow; writes a line for each step.
+	/// folder, which the configuration does not allow, and a file of the sibling folder DOCS; writes a line for each step.
 	/// </summary>
 	static void FileBrowser(HttpContext context)
 	{
 		ConfigFile config = ConfigFile.LoadConfigFile(context.Server.MapPath("~/files.config"));
-		EditorFileManager files = new EditorFileManager(context, config.GetAvailableItems("files")[0], new EditorWebFileProvider());
+		EditorWebFileProvider provider = new EditorWebFileProvider();
+		EditorFileManager files = new EditorFileManager(context, config.GetAvailableItems("files")[0], provider);
 		Action list = delegate
 		{
 			foreach (PathItem item in files.GetItems("/", GetItemOption.None))
@@ -142,6 +143,8 @@ public class TestHandler : IHttpHandler
 		list();
 		try { files.DeleteFolder("/", "sub"); }
 		catch (Exception ex) { context.Response.Write(ex.Message); }
+		try { provider.LoadFile(provider.GetRootId(files.Storage), "../DOCS/x.txt"); }
+		catch (Exception ex) { context.Response.Write("\n" + ex.Message); }
 	}
 }
 

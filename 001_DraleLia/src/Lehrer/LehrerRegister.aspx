@@ -52,7 +52,7 @@
   </div>
   <uc:Footer ID="Footer1" runat="server" />
   <asp:SqlDataSource ID="SqlDataSource1" runat="server" ConnectionString="<%$ ConnectionStrings:LPConnectionString %>"
-    SelectCommand="SELECT Schulhausnr, Bezeichnung FROM Schulhaus ORDER BY Bezeichnung" />
+    SelectCommand="SELECT Schulhausnr, Bezeichnung FROM Schulhaus WHERE aktiv=1 ORDER BY Bezeichnung" />
 </form>
 </body>
 </html>

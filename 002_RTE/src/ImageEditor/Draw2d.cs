@@ -263,7 +263,7 @@ namespace RTE.ImageEditor
             }
 
             Bitmap k = new Bitmap(w, h);
-            k.SetResolution(_canvas.HorizontalResolution, _canvas.VerticalResolution);
+            if (_canvas.HorizontalResolution > 0) k.SetResolution(_canvas.HorizontalResolution, _canvas.VerticalResolution);
             Graphics g = Graphics.FromImage(k);
             g.InterpolationMode = InterpolationMode.HighQualityBicubic;
             g.DrawImage(_canvas, new Rectangle(0, 0, w, h), new Rectangle(x, y, w, h), GraphicsUnit.Pixel);
@@ -314,7 +314,7 @@ namespace RTE.ImageEditor
                 int height = (int)Math.Ceiling(_canvas.Width * Math.Sin(theta) + _canvas.Height * Math.Cos(theta));
                 //生成比整图大一圈的底图
                 Bitmap dest = new Bitmap(width, height * 2);
-                dest.SetResolution(_canvas.HorizontalResolution, _canvas.VerticalResolution);
+                if (_canvas.HorizontalResolution > 0) dest.SetResolution(_canvas.HorizontalResolution, _canvas.VerticalResolution);
 
                 //Graphics对象
                 Graphics graph = Graphics.FromImage(dest);
@@ -352,7 +352,7 @@ namespace RTE.ImageEditor
 
                 //生成新的_canvas
                 _canvas = new Bitmap(width, height);
-                _canvas.SetResolution(dest.HorizontalResolution, dest.VerticalResolution);
+                if (dest.HorizontalResolution > 0) _canvas.SetResolution(dest.HorizontalResolution, dest.VerticalResolution);
                 Graphics g = Graphics.FromImage(_canvas);
                 g.InterpolationMode = InterpolationMode.HighQualityBicubic;
                 g.SmoothingMode = SmoothingMode.HighQuality;
@@ -376,7 +376,7 @@ namespace RTE.ImageEditor
             Rectangle rect = new Rectangle(sx, sy, sw, sh);
 
             Bitmap k = new Bitmap(rect.Width, rect.Height);
-            k.SetResolution(_canvas.HorizontalResolution, _canvas.VerticalResolution);
+            if (_canvas.HorizontalResolution > 0) k.SetResolution(_canvas.HorizontalResolution, _canvas.VerticalResolution);
 
             Graphics g = Graphics.FromImage(k);
             g.SmoothingMode = SmoothingMode.HighQuality;
