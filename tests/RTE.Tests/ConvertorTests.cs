@@ -46,4 +46,12 @@ public class ConvertorTests
 		Assert.Contains(@"\intbl b\cell", rtf);
 		Assert.Contains(@"\row", rtf);
 	}
+
+	[Fact]
+	public void RTF_load_and_save_gives_the_same_RTF_again_lists_included()
+	{
+		string rtf = new HTML2RTF(new RTF2HTML(@"{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}\f0\fs20 Absatz\par\pard\li360 \bullet\tab eins\par}").HTML).RTF.ToString();
+		Assert.Equal(rtf, new HTML2RTF(new RTF2HTML(rtf).HTML).RTF.ToString());
+		Assert.Contains(@"\li360 \'95\tab eins\par", rtf);
+	}
 }

@@ -85,6 +85,12 @@ namespace RTE.Convertor.RTF
 					foreach (XmlElement tr in e.SelectNodes(".//tr"))
 						WriteRow(tr);
 					return;
+				case "span":
+					if (GetStyle(e, "display") != "inline-block" || e.HasChildNodes) break;
+					OpenParagraph();
+					_body.Append(@"\tab ");
+					_space = false;
+					return;
 				case "li":
 					CloseParagraph();
 					XmlElement list = e.ParentNode as XmlElement;
@@ -112,14 +118,16 @@ namespace RTE.Convertor.RTF
 				else if (align.StartsWith("right")) _align = @"\qr";
 				else if (align.StartsWith("justify")) _align = @"\qj";
 				else if (align.StartsWith("left")) _align = "";
+				string[] margin = GetStyle(e, "margin").Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
 				if (tag == "ul" || tag == "ol" || tag == "blockquote" || tag == "dd") _indent += 360;
+				else if (margin.Length > 0) _indent += HalfPoints(margin[margin.Length == 4 ? 3 : margin.Length == 1 ? 0 : 1]) * 10;
 				if (tag == "pre") _pre = true;
 			}
 
 			string format = GetFormat(e, tag);
 			if (format.Length > 0)
 			{
-				OpenParagraph();
+				if (!block) OpenParagraph();
 				_body.Append("{").Append(format).Append(" ");
 			}
 			if (tag == "hr")
@@ -128,6 +136,7 @@ namespace RTE.Convertor.RTF
 				_body.Append(@"\brdrb\brdrs\brdrw10 ");
 			}
 			WriteChildren(e);
+			if (block) CloseParagraph();
 			if (format.Length > 0)
 				_body.Append("}");
 			if (block)
