@@ -3,6 +3,7 @@ using System.Diagnostics;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
+using System.IO.Compression;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
@@ -150,6 +151,41 @@ public class PdfTests
 		// the target (Ziel) stands two lines below the link (Sprung)
 		double below = double.Parse(link.Groups[2].Value, System.Globalization.CultureInfo.InvariantCulture) - double.Parse(link.Groups[1].Value, System.Globalization.CultureInfo.InvariantCulture);
 		Assert.InRange(below, 10, 40);
+	}
+
+	[Fact]
+	public void HTML2PDF_draws_each_cell_at_its_column_width()
+	{
+		HttpContext.Current = new HttpContext(new HttpRequest("", "http://127.0.0.1/page.aspx", ""), new HttpResponse(TextWriter.Null));
+		HTML2PDF converter;
+		try
+		{
+			converter = new HTML2PDF("<body><table border=\"1\"><tr><td>Name</td><td>Ort</td><td>Jahr</td></tr><tr><td>M\u00fcller AG</td><td>K\u00f6ln</td><td>2024</td></tr></table></body>");
+		}
+		finally
+		{
+			HttpContext.Current = null;
+		}
+		MemoryStream pdf = new MemoryStream();
+		converter.Save(pdf);
+		string raw = Encoding.GetEncoding(1252).GetString(pdf.ToArray());
+		int start = raw.IndexOf("stream\n") + 9;   // past the zlib header
+		string content = new StreamReader(new DeflateStream(new MemoryStream(pdf.ToArray(), start, raw.IndexOf("endstream") - start), CompressionMode.Decompress)).ReadToEnd();
+		// the cells' top and bottom borders: each ends where a column starts or at the table's right edge
+		MatchCollection borders = Regex.Matches(content, @"rg (\d+) \d+ (\d+) 1 re f");
+		Assert.Equal(12, borders.Count);
+		string starts = " ";
+		int right = 0;
+		foreach (Match border in borders)
+		{
+			starts += border.Groups[1].Value + " ";
+			right = Math.Max(right, int.Parse(border.Groups[1].Value) + int.Parse(border.Groups[2].Value));
+		}
+		foreach (Match border in borders)
+		{
+			int end = int.Parse(border.Groups[1].Value) + int.Parse(border.Groups[2].Value);
+			Assert.True(end == right || starts.Contains(" " + end + " "), border.Value);
+		}
 	}
 
 	[Fact]

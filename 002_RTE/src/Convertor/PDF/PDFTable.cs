@@ -97,7 +97,7 @@ namespace RTE.Convertor.PDF
                             for (int j2 = col - this[i].SubRect(rectIndex).ShowCol + 1; j2 <= col; j2++)
                                 widthTillNow += colwidths[j2];
 
-                            if (this[i].SubRect(rectIndex).ContentWidth != widthTillNow)
+                            if (this[i].SubRect(rectIndex).Width != widthTillNow)
                             {
                                 this[i].SubRect(rectIndex).AdjustContentWidth(colwidths[col]);
                             }
