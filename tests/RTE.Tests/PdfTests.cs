@@ -160,7 +160,7 @@ public class PdfTests
 		HTML2PDF converter;
 		try
 		{
-			converter = new HTML2PDF("<body><table border=\"1\"><tr><td>Name</td><td>Ort</td><td>Jahr</td></tr><tr><td>M\u00fcller AG</td><td>K\u00f6ln</td><td>2024</td></tr></table></body>");
+			converter = new HTML2PDF("<body><table border=\"1\"><tr><td>Name</td><td>Ort</td><td>Jahr</td></tr><tr><td>M\u00fcller AG</td><td>K\u00f6ln</td><td>2024</td></tr><tr><td colspan=\"2\">Kopf</td><td>x</td></tr><tr><td>y</td><td colspan=\"2\">Fuss</td></tr></table></body>");
 		}
 		finally
 		{
@@ -173,7 +173,7 @@ public class PdfTests
 		string content = new StreamReader(new DeflateStream(new MemoryStream(pdf.ToArray(), start, raw.IndexOf("endstream") - start), CompressionMode.Decompress)).ReadToEnd();
 		// the cells' top and bottom borders: each ends where a column starts or at the table's right edge
 		MatchCollection borders = Regex.Matches(content, @"rg (\d+) \d+ (\d+) 1 re f");
-		Assert.Equal(12, borders.Count);
+		Assert.Equal(20, borders.Count);
 		string starts = " ";
 		int right = 0;
 		foreach (Match border in borders)

@@ -99,7 +99,7 @@ namespace RTE.Convertor.PDF
 
                             if (this[i].SubRect(rectIndex).Width != widthTillNow)
                             {
-                                this[i].SubRect(rectIndex).AdjustContentWidth(colwidths[col]);
+                                this[i].SubRect(rectIndex).AdjustContentWidth(widthTillNow);
                             }
                             else
                             {
@@ -152,7 +152,7 @@ namespace RTE.Convertor.PDF
 
                     int maxHeight = 0;
 
-                    this[i].SubRect(rectIndex).AdjustContentWidth(colwidths[lastCol] + leftWidth);
+                    this[i].SubRect(rectIndex).AdjustContentWidth(this[i].SubRect(rectIndex).Width + leftWidth);
                     // Cells to the right of the widened cell move over by the same amount.
                     for (j = rectIndex + 1; j < this[i].SubCount; j++)
                     {
