@@ -37,7 +37,7 @@ namespace RTE
 		/// Placeholders for string.Format in Render: {0} HTML-encoded file name, {1} DirtyText or
 		/// empty for custom files, {2} size string, {3} file guid.
 		/// </summary>
-		internal string TextTemplate = "{0} ({1})";
+		internal string TextTemplate = "{0}{1} ({2})";
 		internal string DirtyText = "*" ;
 
 		protected internal AttachmentItem(UploadAttachments parent)
