@@ -264,6 +264,7 @@ namespace RTE
 			StringWriter writer = new StringWriter();
 			BBCodeNode headnode = ParseHtmlCode(code);
 			BuildRelation(headnode);
+			bool incode = false;
 
 			for (BBCodeNode pnode = headnode; pnode != null; pnode = pnode.NextNode)
 			{
@@ -272,7 +273,7 @@ namespace RTE
 					// 文本节点
 					if (pnode.Value != null)
 					{
-						writer.Write(HttpUtility.HtmlEncode(pnode.Value).Replace("\r", "").Replace("\n", "<br/>"));
+						writer.Write(HttpUtility.HtmlEncode(pnode.Value).Replace("\r", "").Replace("\n", incode ? "\n" : "<br/>"));
 					}
 					continue;
 				}
@@ -285,7 +286,7 @@ namespace RTE
 						continue;
 					
 					case "h":
-						if (pnode.EndTag == null)
+						if (pnode.EndTag == null || !OnlyNumber(pnode.Value))
 							continue;
 
 						pnode.EndTag.Value = pnode.Value;
@@ -305,15 +306,20 @@ namespace RTE
 						continue;
 
 					case "img":
-						writer.Write("<img src='");
+						if (pnode.EndTag != null)
+							pnode.EndTag.Value = pnode.Value == null ? "" : null;
 						if(pnode.Value != null)
 						{
+							writer.Write("<img src='");
 							writer.Write(HttpUtility.HtmlEncode(pnode.Value));
 							writer.Write("'/>");
 						}
+						else if (pnode.EndTag != null)
+							writer.Write("<img src='");
 						continue;
 					case "/img":
-						writer.Write("'/>");
+						if (pnode.Value != null)
+							writer.Write("'/>");
 						continue;
 
 					case "sub":
@@ -481,9 +487,11 @@ namespace RTE
 						continue;
 
 					case "code":
+						incode = true;
 						writer.Write("<textarea class='ubb_tag_code' style='width:400px;height:240px;'>");
 						continue;
 					case "/code":
+						incode = false;
 						writer.Write("</textarea>");
 						continue;
 

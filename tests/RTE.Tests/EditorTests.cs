@@ -93,6 +93,16 @@ public class EditorTests
 	}
 
 	[Fact]
+	public void BBCode_mode_posts_BBCode_back_as_html()
+	{
+		Editor editor = NewEditor();
+		editor.RenderMode = RTERenderMode.BBCode;
+		Post(editor, "[b]fett[/b]\n[img]bild.png[/img] [img=logo.png][/img][code]a\nb[/code]");
+		Assert.Equal("<b>fett</b><br/><img src='bild.png'/> <img src='logo.png'/>"
+			+ "<textarea class='ubb_tag_code' style='width:400px;height:240px;'>a\nb</textarea>", editor.Text);
+	}
+
+	[Fact]
 	public void ConvertToXHTML_turns_posted_tag_soup_into_xhtml()
 	{
 		Editor editor = NewEditor();
