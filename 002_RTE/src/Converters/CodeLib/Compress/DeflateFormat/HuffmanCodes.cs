@@ -38,8 +38,11 @@ namespace RTE.Converters.CodeLib.Compress.DeflateFormat
 
 			HuffmanTree CodeLengthHuffmanCode = HuffmanTree.FromCodeLengths(CodeLengthCodeLength);
 
-			int[] AlphabetCodeLengths = ReadCodeLengths(input, AlphabetCodeLengthCount, CodeLengthHuffmanCode);
-			int[] DistanceCodeLengths = ReadCodeLengths(input, DistanceCodeLengthCount, CodeLengthHuffmanCode);
+			int[] AllCodeLengths = ReadCodeLengths(input, AlphabetCodeLengthCount + DistanceCodeLengthCount, CodeLengthHuffmanCode);
+			int[] AlphabetCodeLengths = new int[AlphabetCodeLengthCount];
+			Array.Copy(AllCodeLengths, 0, AlphabetCodeLengths, 0, AlphabetCodeLengthCount);
+			int[] DistanceCodeLengths = new int[DistanceCodeLengthCount];
+			Array.Copy(AllCodeLengths, AlphabetCodeLengthCount, DistanceCodeLengths, 0, DistanceCodeLengthCount);
 						
 			return new HuffmanCodes(AlphabetCodeLengths, DistanceCodeLengths);
 		}
