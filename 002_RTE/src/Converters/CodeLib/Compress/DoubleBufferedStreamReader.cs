@@ -141,7 +141,7 @@ namespace RTE.Converters.CodeLib.Compress
 		public byte[] ReadBytes(int count)
 		{
 			byte[] result = PeekBytes(count);
-			position += count;
+			position += result.Length;
 			
 			CheckPosition();
 			
