@@ -53,7 +53,7 @@ namespace RTE.Converters.Html
 				// before they are built.
 				if(o.StyleNameValues == null)o.StyleNameValues = new Hashtable();
 				if(!o.StyleNameValues.ContainsKey("text-align") || o.StyleNameValues["text-align"].ToString() ==null || o.StyleNameValues["text-align"].ToString()=="")
-				o.StyleNameValues.Add("text-align","center");
+				o.StyleNameValues["text-align"] = "center";
 
 
 				DocumentItem di = o.CreateDocumentItem(a);
