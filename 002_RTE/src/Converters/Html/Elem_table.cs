@@ -123,7 +123,14 @@ namespace RTE.Converters.Html
 			// 200.
 			if (StyleNameValues.ContainsKey("width"))
 				if (StyleNameValues[("width")].ToString().IndexOf("%")==-1)
-					res.Width    			 = (float) Unit.Parse(StyleNameValues[("width")].ToString()).Value; 
+					try
+					{
+						res.Width    			 = (float) Unit.Parse(StyleNameValues[("width")].ToString()).Value; 
+					}
+					catch (FormatException)
+					{
+						// A keyword width such as auto keeps the attribute value.
+					}
 
 			// These run after the attribute-based fields, so anything they set on OwnStyle
 			// replaces the values assigned above.
