@@ -349,7 +349,7 @@ namespace RTE.Converters.Html
 		private static void SaveImageToFile( System.Drawing.Image image, string file )
 		{
 			string path = Path.GetDirectoryName( file );
-			if( !Directory.Exists( path ) )
+			if( path != null && path.Length > 0 && !Directory.Exists( path ) )
 			{
 				Directory.CreateDirectory( path );
 			}
