@@ -309,6 +309,10 @@ namespace RTE.Converters.LayoutSystem
         {
             ItemStyle style = MergeStyle(baseStyle, Attributes);
             ArrayList ret = new ArrayList();
+            if (EmbededItems.Count == 0 && Chars != null && Chars != "")
+            {
+                ret.Add(new RichText(Chars, style));
+            }
             foreach (ParagraphItem item in EmbededItems)
             {
                 if (item is PlainText)
