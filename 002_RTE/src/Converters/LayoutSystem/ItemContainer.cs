@@ -111,6 +111,11 @@ namespace RTE.Converters.LayoutSystem
 			item.Parent = this;
             if (item.ItemStyle != null && item.ItemStyle.PageBreakBefore)
 			{
+                if (para != null)
+                {
+                    Items.Add(para);
+                    para = null;
+                }
 				Items.Add(new PageBreak());
 			}
             if (item is ParagraphItem)
@@ -133,6 +138,11 @@ namespace RTE.Converters.LayoutSystem
             }
             if (item.ItemStyle != null && item.ItemStyle.PageBreakAfter)
             {
+                if (para != null)
+                {
+                    Items.Add(para);
+                    para = null;
+                }
                 Items.Add(new PageBreak());
             }
 		}
@@ -156,13 +166,13 @@ namespace RTE.Converters.LayoutSystem
         {
             if (para != null)
             {
-                para.OwnStyle.Align = OwnStyle.Align;
-                para.OwnStyle.Font = OwnStyle.Font;
-                para.OwnStyle.FontColor = OwnStyle.FontColor;
-                para.OwnStyle.FontFamily = OwnStyle.FontFamily;
-                para.OwnStyle.FontSize = OwnStyle.FontSize;
-                para.OwnStyle.FontStyle = OwnStyle.FontStyle;
-                para.OwnStyle.FillColor = OwnStyle.FillColor;
+                para.OwnStyle.Align = Style.Align;
+                para.OwnStyle.Font = Style.Font;
+                para.OwnStyle.FontColor = Style.FontColor;
+                para.OwnStyle.FontFamily = Style.FontFamily;
+                para.OwnStyle.FontSize = Style.FontSize;
+                para.OwnStyle.FontStyle = Style.FontStyle;
+                para.OwnStyle.FillColor = Style.FillColor;
                 Items.Add(para);
                 para = null;
             }
@@ -351,7 +361,15 @@ namespace RTE.Converters.LayoutSystem
 				{
 					foreach (TableCell cell in row.Cells)
 					{
-						cell.Style.Padding = new Padding(Style.CellPadding);
+						BoxStyle inherited = cell.Style;
+						cell.OwnStyle.Align = inherited.Align;
+						cell.OwnStyle.Font = inherited.Font;
+						cell.OwnStyle.FontColor = inherited.FontColor;
+						cell.OwnStyle.FontFamily = inherited.FontFamily;
+						cell.OwnStyle.FontSize = inherited.FontSize;
+						cell.OwnStyle.FontStyle = inherited.FontStyle;
+						cell.OwnStyle.FillColor = inherited.FillColor;
+						cell.OwnStyle.Padding = new Padding(Style.CellPadding);
 					}
 				}
 			}
@@ -416,7 +434,7 @@ namespace RTE.Converters.LayoutSystem
 					cell.ColumnIndex = col;
 					for (int t=0; t<cell.ColumnSpan; t++)
 					{
-						for (int s=0; s<cell.RowSpan; s++)
+						for (int s=0; s<cell.RowSpan && i + s < Rows.Count; s++)
 						{
 							grid[i + s, col] = true;
 						}
