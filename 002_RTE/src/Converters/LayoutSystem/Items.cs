@@ -157,9 +157,10 @@ namespace RTE.Converters.LayoutSystem
 			// Holds the display height of the first part, truncated to whole pixels; the second
 			// part gets the rest.
 			int width = (int)(contentArea.Bottom - this.Location.Y);
-			float h = this.Data.Height * (contentArea.Bottom - this.Location.Y) / this.Height; // The height of cut image
-			Image firstImage = new Image(this.Location, Width, width, new RectangleF(PointF.Empty, new SizeF(Data.Width, h)), Data);
-			Image secondImage = new Image(new PointF(this.Location.X, contentArea.Top), this.Width, this.Height - width, new RectangleF(new PointF(0, h), new SizeF(Data.Width, Data.Height - h)), Data);
+			RectangleF src = SrcRect.IsEmpty ? new RectangleF(0, 0, Data.Width, Data.Height) : SrcRect;
+			float h = src.Height * (contentArea.Bottom - this.Location.Y) / this.Height; // The height of cut image
+			Image firstImage = new Image(this.Location, Width, width, new RectangleF(src.X, src.Y, src.Width, h), Data);
+			Image secondImage = new Image(new PointF(this.Location.X, contentArea.Top), this.Width, this.Height - width, new RectangleF(src.X, src.Y + h, src.Width, src.Height - h), Data);
 			firstPart.Add(firstImage);
 			secondPart.Add(secondImage);
 		}
