@@ -165,7 +165,7 @@ namespace RTE.Converters.LayoutSystem
             {
                 Rect rect = new Rect(
                     new PointF(Xpos + paragraph.Style.Margin.Left, Ypos + paragraph.Style.Margin.Top),
-                    RightBorder - paragraph.Style.Margin.Right * 2,
+                    RightBorder - paragraph.Style.Margin.Right - Xpos - paragraph.Style.Margin.Left,
                     paraLines.OuterBound.Bottom + paragraph.Style.Padding.Bottom,
                     paragraph.Style.FillColor,
                     paragraph.Style.Border);
@@ -517,9 +517,8 @@ namespace RTE.Converters.LayoutSystem
             else if (box.OwnStyle.DisplayInline)
             {
                 LayoutGlobal.PrevBoxInline = true;
-                // Inline boxes share one row, so Y is set to the row's stored height rather than
+                // Inline boxes share one row, so Y is kept at the row's top rather than
                 // advanced.
-                Ypos = LayoutGlobal.LastHeight;
                 Xpos += LayoutGlobal.LastXRange;
                 LayoutGlobal.LastXRange = Xpos + desiredWidth;
             }
