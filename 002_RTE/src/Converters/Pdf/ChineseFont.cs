@@ -12,9 +12,9 @@ namespace RTE.Converters.Pdf
     {
         #region static fields
         /// <summary>
-        /// These descriptor objects are shared by every ChineseFont instance. A change made through
-        /// one font shows up in all of them, and each assignment to FontDescriptor overwrites the
-        /// shared FontName.
+        /// The cidinfo object is shared by every ChineseFont instance, so a change made through one
+        /// font shows up in all of them. Each font gets its own descriptor, because each assignment
+        /// to FontDescriptor overwrites that descriptor's FontName.
         /// </summary>
         public static CIDSystemInfo cidinfo = new CIDSystemInfo();
         public static CIDFontDescriptor fontdesc = new CIDFontDescriptor();
@@ -57,7 +57,10 @@ namespace RTE.Converters.Pdf
             ChineseFont.CIDSystemInfo = cidinfo;
             // BaseFont has to be set first, because the FontDescriptor setter copies it into
             // FontName.
-            ChineseFont.FontDescriptor = fontdesc;
+            CIDFontDescriptor descriptor = new CIDFontDescriptor();
+            descriptor.Flags = FontDescriptorFlag.Serif | FontDescriptorFlag.Nonsymbolic;
+            descriptor.FontBBox = new PdfRectangle(-134.0, -254.0, 1135.0, 1159.0);
+            ChineseFont.FontDescriptor = descriptor;
             // CIDs not listed in the widths below use this default of 1000 units.
             ChineseFont.DefaultGlyphWidth = 1000;
             // Each group has one of two forms: a start CID followed by an array of consecutive
