@@ -80,7 +80,7 @@ using System;
 	      if(r != null){
 	        return r.Value;
 	      }
-	      return 0;//default value
+	      return 1;//default value
 	    }
 	    set{this["CA"] = new PdfReal(value);}
 	  }
@@ -91,7 +91,7 @@ using System;
 	      if(r != null){
 	        return r.Value;
 	      }
-	      return 0;//default value
+	      return 1;//default value
 	    }
 	    set{this["ca"] = new PdfReal(value);}
 	  }
