@@ -135,17 +135,17 @@ namespace RTE.Converters.Pdf
 			{
 				// Reading this property creates and stores an empty appearance when none exists,
 				// so a plain read adds a key to the output.
-				AnnotationAppearance ap = this["Appearance"] as AnnotationAppearance;
+				AnnotationAppearance ap = this["AP"] as AnnotationAppearance;
 				if(ap==null)
 				{
 					ap=new AnnotationAppearance();
-					this["Appearance"]=ap;
+					this["AP"]=ap;
 				}
 				return ap;
 			}
 			set
 			{
-				this["Appearance"]=value;
+				this["AP"]=value;
 			}
 		}
 
