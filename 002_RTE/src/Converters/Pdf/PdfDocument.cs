@@ -568,11 +568,28 @@ namespace RTE.Converters.Pdf
 			PdfPage page = GetPage(pageNum);
             if (page == null) return;
 
-			PageTree.Kids.Items.Remove(page);
+			RemoveFromTree(PageTree, page);
 			// Removing the page and its content leaves holes in the numbering, which Save writes
 			// as free entries.
 			PdfObjects.Remove(page.Identifier);
 			PdfObjects.Remove(page.Content.Identifier);
+		}
+
+		private static bool RemoveFromTree(PdfPageTree pageTree, PdfPage page)
+		{
+			if(pageTree.Kids.Items.Contains(page))
+			{
+				pageTree.Kids.Items.Remove(page);
+				return true;
+			}
+			foreach(object tmp in pageTree.Kids.Items)
+			{
+				if(tmp is PdfPageTree && RemoveFromTree(tmp as PdfPageTree, page))
+				{
+					return true;
+				}
+			}
+			return false;
 		}
 		/// <summary>
 		/// Add a font as resource to pdf document
