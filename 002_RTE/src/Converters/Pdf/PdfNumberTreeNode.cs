@@ -59,6 +59,7 @@ public class PdfNumberTreeNode : PdfDictionary{
 		// overall range. For example, kids [3,9] and [10,20] give [3,9,10,20], which is written as
 		// Limits [3 20].
 		if(kids.Count == 0){
+			Items.Sort(new CompareItemByKey());
 			limitkeys.Add( ((Pair)(Items[0])).Left );
 			limitkeys.Add( ((Pair)(Items[Items.Count-1])).Left );
 		} else {
