@@ -133,7 +133,7 @@ namespace RTE.Converters.Pdf {
 
         public override void Output(PdfWriter writer) {
             // Output keeps at most four decimals, so 1.23456 is written as 1.2346.
-            writer.Write(Math.Round(Value, 4).ToString());
+            writer.Write(Math.Round(Value, 4).ToString(System.Globalization.CultureInfo.InvariantCulture));
         }
 
         /// <summary>
