@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Globalization;
 using System.Drawing;
 using RTE.Converters.CodeLib;
 using RTE.Converters.CodeLib.Png;
@@ -20,7 +21,7 @@ namespace RTE.Converters.Pdf
 		public override void Output(PdfWriter writer)
 		{
 			// Coordinates are rounded to 4 decimals to keep the content stream short.
-			writer.Write(string.Format("{0} {1}",Math.Round(X, 4),Math.Round(Y, 4)));
+			writer.Write(string.Format(CultureInfo.InvariantCulture, "{0} {1}",Math.Round(X, 4),Math.Round(Y, 4)));
 		}
 	}
 	
@@ -41,7 +42,7 @@ namespace RTE.Converters.Pdf
 
 		public override void Output(PdfWriter writer)
 		{//[llx lly width height]
-			writer.Write(string.Format("{0} {1} {2} {3}",
+			writer.Write(string.Format(CultureInfo.InvariantCulture, "{0} {1} {2} {3}",
 				Math.Round(X,4),Math.Round(Y,4),Math.Round(Width,4),Math.Round(Height,4)));
 		}
 	}
