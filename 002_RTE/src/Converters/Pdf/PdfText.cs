@@ -70,11 +70,16 @@ namespace RTE.Converters.Pdf
             Add(new Operation("'", new PdfTextString(TextEncoding, text)));
         }
         /// <summary>
-        /// aw and ac are not written into the operation, so only the text is emitted.
+        /// aw and ac are written into the operation ahead of the text.
         /// </summary>
         public void StartNewLineAddShowText(string text, double aw, double ac)
         {
-            Add(new Operation("\"", new PdfTextString(TextEncoding, text)));
+            PdfArray operands = new PdfArray();
+            operands.writebrackets = false;
+            operands.Add(new PdfReal(aw));
+            operands.Add(new PdfReal(ac));
+            operands.Add(new PdfTextString(TextEncoding, text));
+            Add(new Operation("\"", operands));
         }
         public void ShowText(PdfArray texts)
         {
