@@ -164,6 +164,7 @@ namespace RTE.Converters.Pdf
 			{// it has no kid. return its keys
 				// A leaf takes the first and last stored keys as its limits; this needs at least
 				// one item.
+				Items.Sort(new CompareItemByKey());
 				limitkeys.Add(((Pair)Items[0]).Left.ToString());
 				limitkeys.Add(((Pair)Items[Items.Count-1]).Left);
 			}
@@ -317,10 +318,12 @@ namespace RTE.Converters.Pdf
 			rect.lly = PdfReal.ConvertValue((PdfObject)array.Items[1]);
 			rect.urx = PdfReal.ConvertValue((PdfObject)array.Items[2]);
 			rect.ury = PdfReal.ConvertValue((PdfObject)array.Items[3]);
-			// The items of the source array are kept as they are, while the four fields hold
-			// converted reals; setters change the fields, not the copied items.
+			// The items are the four converted reals, so setters change the written items.
 			rect.Items.Clear();
-			rect.Items.AddRange(array.Items);
+			rect.Items.Add(rect.llx);
+			rect.Items.Add(rect.lly);
+			rect.Items.Add(rect.urx);
+			rect.Items.Add(rect.ury);
 			return rect;
 		}
 
