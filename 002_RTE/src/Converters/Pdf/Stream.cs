@@ -290,20 +290,22 @@ namespace RTE.Converters.Pdf {
 					try {
 						switch(filter) {
 							case StreamFilter.FlateDecode:
-								this.Content = FilterCoding.FlateDecode(this.Content);
 								// Predictor parameters are only checked for the single-dictionary
 								// form. Parameters held in an array are not applied here.
+								FlateDecodeParam param = null;
 								if(this.DecodeParm != null) {
-									FlateDecodeParam param = this.GetDecodeParam();
+									param = this.GetDecodeParam();
 									// Only predictor values 10 to 15 are handled. Any other value
 									// goes through the catch below, leaving the filter back in the
 									// list.
-									if(param.Predictor >= 10 && param.Predictor <= 15) {
-										this.Content = FilterCoding.FlateDecode(this.Content, param);
-										this.RemoveDecodeParam();
-									} else {
+									if(param.Predictor < 10 || param.Predictor > 15) {
 										throw new Exception("Predictor type not supported: " + param.Predictor);
 									}
+								}
+								this.Content = FilterCoding.FlateDecode(this.Content);
+								if(param != null) {
+									this.Content = FilterCoding.FlateDecode(this.Content, param);
+									this.RemoveDecodeParam();
 								}
 								break;
 							case StreamFilter.ASCII85Decode:
