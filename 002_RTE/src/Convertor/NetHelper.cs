@@ -20,7 +20,16 @@ namespace RTE.Convertor
 		{
 			try
 			{
-				return ReadStream(WebRequest.Create(url).GetResponse().GetResponseStream());
+				using (WebResponse response = WebRequest.Create(url).GetResponse())
+				using (Stream responseStream = response.GetResponseStream())
+				{
+					return ReadStream(responseStream);
+				}
+			}
+			catch (WebException ex)
+			{
+				if (ex.Response != null) ex.Response.Close();
+				return null;
 			}
 			catch
 			{
@@ -32,7 +41,16 @@ namespace RTE.Convertor
 		{
 			try
 			{
-				return ReadStream(WebRequest.Create(url).GetResponse().GetResponseStream());
+				using (WebResponse response = WebRequest.Create(url).GetResponse())
+				using (Stream responseStream = response.GetResponseStream())
+				{
+					return ReadStream(responseStream);
+				}
+			}
+			catch (WebException ex)
+			{
+				if (ex.Response != null) ex.Response.Close();
+				return null;
 			}
 			catch
 			{
