@@ -35,6 +35,7 @@ namespace RTE.Convertor.PDF
 		
 		private Graphics g;
 		private IntPtr hdc;
+		private IntPtr hfont = IntPtr.Zero;
 		
 		[DllImport("gdi32.dll", EntryPoint="GetTextMetricsA", CharSet=CharSet.Ansi)]
 		private static extern bool GetTextMetricsA(IntPtr hdc, ref LPTEXTMETRIC lptm);
@@ -44,6 +45,9 @@ namespace RTE.Convertor.PDF
 
 		[DllImport("gdi32.dll",  EntryPoint="SelectObject", CharSet=CharSet.Auto)] 
 		private static extern IntPtr SelectObject(IntPtr hdc, IntPtr hgdiobj);
+
+		[DllImport("gdi32.dll")]
+		private static extern bool DeleteObject(IntPtr hObject);
 
 
 		[DllImport("gdi32.dll")]
@@ -122,7 +126,10 @@ namespace RTE.Convertor.PDF
 		public void SelectFont(Font font)
 		{
 			// Selecting the font sets which font all later metric and data calls read.
-			SelectObject(hdc, font.ToHfont());
+			IntPtr newFont = font.ToHfont();
+			SelectObject(hdc, newFont);
+			if (hfont != IntPtr.Zero) DeleteObject(hfont);
+			hfont = newFont;
 		}
 
 	}
