@@ -51,7 +51,7 @@ namespace RTE.Convertor.PDF
                 html = EditorUtility.ConvertToXml(html, true, false, true);
                 html = EditorUtility.CleanUpHTMLCode(html);
 
-                init(GetUrlAsString(url));
+                init(html);
             }
             catch
             {
@@ -68,7 +68,7 @@ namespace RTE.Convertor.PDF
             {
                 using (Stream str = ws.GetResponseStream())
                 {
-                    using (StreamReader sr = new StreamReader(str, Encoding.ASCII))
+                    using (StreamReader sr = new StreamReader(str, Encoding.UTF8, true))
                     {
                         text = sr.ReadToEnd().Trim();
                     }
@@ -364,7 +364,8 @@ namespace RTE.Convertor.PDF
                     break;
                 case "a":
                     curFont.IsUnderLine = true;
-                    curFont.Link = node.Param.ByName("href").Value;
+                    if (node.Param.ByName("href") != null)
+                        curFont.Link = node.Param.ByName("href").Value;
                     break;
                 case "sub":
                     curFont.Raise = RaiseType.Sub;
