@@ -64,7 +64,7 @@ namespace RTE.Convertor.PDF
 					num=0;
 				}
 			}
-			if(num>0)
+			if(bytes.Length%4!=0)
 			{
 				// A partial final group of n bytes is written as n+1 characters.
 				encode+=Convert4to5(num,bytes.Length%4);
@@ -106,8 +106,10 @@ namespace RTE.Convertor.PDF
 				}
 			}
 			// A trailing group of byteCount characters is turned into byteCount-1 bytes.
-			if(numCount>0)
+			if(byteCount>0)
 			{
+				for(int ct=byteCount;ct<5;ct++)
+					numCount+=(long)(84*Math.Pow(85,4-ct));
 				Convert5to4(numCount, byteCount,retVal);
 			}
 			byte[] ret=new byte[retVal.Count];
