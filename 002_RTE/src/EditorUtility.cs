@@ -298,7 +298,7 @@ namespace RTE
                          @"(<( )*(/)( )*script( )*>)", "</script>",
                          System.Text.RegularExpressions.RegexOptions.IgnoreCase);
                 result = System.Text.RegularExpressions.Regex.Replace(result,
-                         @"(<script>).*(</script>)", string.Empty,
+                         @"(<script>).*?(</script>)", string.Empty,
                          System.Text.RegularExpressions.RegexOptions.IgnoreCase);
 
                 // remove all styles (prepare first by clearing attributes)
@@ -309,7 +309,7 @@ namespace RTE
                          @"(<( )*(/)( )*style( )*>)", "</style>",
                          System.Text.RegularExpressions.RegexOptions.IgnoreCase);
                 result = System.Text.RegularExpressions.Regex.Replace(result,
-                         @"(<style>).*(</style>)", string.Empty,
+                         @"(<style>).*?(</style>)", string.Empty,
                          System.Text.RegularExpressions.RegexOptions.IgnoreCase);
 
                 // insert tabs in spaces of <td> tags
@@ -345,7 +345,7 @@ namespace RTE
 
                 // replace special characters:
                 result = System.Text.RegularExpressions.Regex.Replace(result,
-                         @" ", " ",
+                         @"&nbsp;", " ",
                          System.Text.RegularExpressions.RegexOptions.IgnoreCase);
 
                 result = System.Text.RegularExpressions.Regex.Replace(result,
@@ -753,7 +753,7 @@ namespace RTE
                 cleanText = Regex.Replace(cleanText, "\\s*PAGE-BREAK-BEFORE: [^\\s;]+;?\""
                     , "\n", RegexOptions.IgnoreCase | RegexOptions.Multiline);
 
-                cleanText = Regex.Replace(cleanText, "\\s*mso-[^:]+:[^\\s;]+;?\"", "",
+                cleanText = Regex.Replace(cleanText, "\\s*mso-[^:]+:[^\\s;]+;?\"", "\"",
                     RegexOptions.IgnoreCase | RegexOptions.Multiline);
 
                 cleanText = Regex.Replace(cleanText, "<font\\s*>(.*?)<\\/font>",
