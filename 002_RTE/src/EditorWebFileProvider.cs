@@ -386,6 +386,11 @@ namespace RTE
 		/// </summary>
 		private static void Directory_Copy(string src, string dst, FileFilter filter)
 		{
+			Directory_Copy(src, dst, filter, Path.GetFullPath(dst).TrimEnd(new char[]{Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar}));
+		}
+
+		private static void Directory_Copy(string src, string dst, FileFilter filter, string root)
+		{
 			if(!Directory.Exists(dst))
 				Directory.CreateDirectory(dst);
 
@@ -403,9 +408,12 @@ namespace RTE
 			foreach(string dir in dirs)
 			{
 				f = dir;
+				// the target folder itself is never copied into itself
+				if(string.Compare(Path.GetFullPath(f).TrimEnd(new char[]{Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar}), root, StringComparison.Ordinal) == 0)
+					continue;
 				name = Path.GetFileName(f);
 				path = Path.Combine(dst, name);
-				Directory_Copy(f, path, filter);
+				Directory_Copy(f, path, filter, root);
 			}
 		}
 
