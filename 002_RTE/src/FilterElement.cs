@@ -152,7 +152,10 @@ namespace RTE
 				if (all)
 					nextnode = EndTag.NextNode;
 				else
+				{
 					EndTag.Remove(false);
+					nextnode = NextNode;
+				}
 			}
 
 			if (prevnode != null)
