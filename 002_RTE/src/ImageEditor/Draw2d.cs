@@ -380,7 +380,7 @@ namespace RTE.ImageEditor
 
             Graphics g = Graphics.FromImage(k);
             g.SmoothingMode = SmoothingMode.HighQuality;
-            g.DrawImage(_canvas, new Rectangle(1, 1, k.Width, k.Height), rect, GraphicsUnit.Pixel);
+            g.DrawImage(_canvas, new Rectangle(0, 0, k.Width, k.Height), rect, GraphicsUnit.Pixel);
 
             return k;
         }
