@@ -273,6 +273,7 @@ namespace RTE.ImageEditor
                 if(ss.Length>0)
                 {
                     Point[] pts = new Point[ss.Length];
+                    int n = 0;
                     for (int j=0; j<ss.Length; j++)
                     {
                         if( ss[j]==null || ss[j]=="" )
@@ -284,9 +285,10 @@ namespace RTE.ImageEditor
                             String[] sss = ss[j].Split('_');
                             int ux = Convert.ToInt32(sss[0]) - q.SX;
                             int uy = Convert.ToInt32(sss[1]) - q.SY;
-                            pts[j] = new Point(ux, uy);
+                            pts[n++] = new Point(ux, uy);
                         }
                     }
+                    Array.Resize(ref pts, n);
                     i.DrawLines(pts, q.LineWidth, cc);
                 }
 
