@@ -2,6 +2,7 @@ using System;
 using System.Xml;
 using System.Collections;
 using System.ComponentModel;
+using System.Reflection;
 
 
 namespace RTE.Impl
@@ -69,10 +70,9 @@ namespace RTE.Impl
 
 		private static Type GetIListItemType(Type t)
 		{
-			PropertyDescriptor pd = TypeDescriptor.GetDefaultProperty(t);
-			if (pd == null) return null;
-			if (pd.Name == "Item") return pd.PropertyType;
-			return null;
+			PropertyInfo pi = t.GetProperty("Item", new Type[] { typeof(int) });
+			if (pi == null) return null;
+			return pi.PropertyType;
 		}
 
 		protected internal override void FormatElement(XmlElement e)
