@@ -1,5 +1,6 @@
 using System;
 using System.Xml;
+using System.Globalization;
 
 
 namespace RTE.Impl
@@ -10,9 +11,9 @@ namespace RTE.Impl
 
 		internal ClientNumber(XmlElement e)
 		{
-			// Parsed and written with the current culture, so a server culture using a comma
-			// decimal separator changes the text format.
-			v = double.Parse(e.GetAttribute("v"));
+			// Parsed and written with the invariant culture, so the server culture
+			// does not change the text format.
+			v = double.Parse(e.GetAttribute("v"), CultureInfo.InvariantCulture);
 		}
 
 		internal ClientNumber(double d)
@@ -36,7 +37,7 @@ namespace RTE.Impl
 			if (e == null) throw new ArgumentNullException("e");
 			
 			e.SetAttribute("t", "number");
-			e.SetAttribute("v", v.ToString());
+			e.SetAttribute("v", v.ToString(CultureInfo.InvariantCulture));
 		}
 
 	}
