@@ -65,10 +65,8 @@ namespace RTE.Impl
 						if(i == 0)
 							break;
 						ms.Write(buffer, 0, i);
-						// A short read is taken as the end of data, so output may be cut short if
-						// the library returns partial reads before the end.
-						if(i < buffer.Length)
-							break;					
+						// A short read is not taken as the end of data; reading goes on until
+						// Read returns zero.
 					}
 					return ms.ToArray();
 				}
