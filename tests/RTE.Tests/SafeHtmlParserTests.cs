@@ -21,5 +21,6 @@ public class SafeHtmlParserTests
 		check.LoadXml(root.OuterXml);
 		Assert.Equal("Einszwei fettdrei", check.DocumentElement.InnerText);
 		Assert.NotNull(check.SelectSingleNode("//br"));
+		Assert.Equal("Salz & Pfeffer <3", Parse("Salz & Pfeffer &lt;3").InnerText);
 	}
 }

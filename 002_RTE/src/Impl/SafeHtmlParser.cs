@@ -593,7 +593,7 @@ namespace RTE.Impl
 				}
 				
 				string tmp=str.Substring(pos,i-pos);
-				pos=i+1;
+				pos=(j!=-1)?i:i+1;
 
 				return tmp;
 			}
@@ -637,7 +637,7 @@ namespace RTE.Impl
 				string tmp=str.Substring(pos,i-pos);
 				// Unlike the single-character versions, this one moves pos past the whole
 				// terminator.
-				pos=i+find.Length;
+				pos=(j!=-1)?i:i+find.Length;
 				return tmp;
 			}
 			else return "";
@@ -809,6 +809,7 @@ namespace RTE.Impl
 				if(html[index2]=='&')
 				{
 					sb.Append(html,index1,index2-index1);
+					index1=index2;
 					pos=index2;
 				}
 				else
