@@ -3,6 +3,7 @@ using System.IO;
 using System.Text;
 using System.Web;
 using System.Collections;
+using System.Globalization;
 
 namespace RTE
 {
@@ -50,7 +51,7 @@ namespace RTE
 
         public static implicit operator JSON_Base(float val)
         {
-            return new JSON_RawData(val, val.ToString());
+            return new JSON_RawData(val, val.ToString(CultureInfo.InvariantCulture));
         }
 
         public static implicit operator JSON_Base(double val)
@@ -66,12 +67,12 @@ namespace RTE
             else if (double.IsNegativeInfinity(val))
                 return new JSON_RawData(val, "-Infinity");
             else
-                return new JSON_RawData(val, val.ToString());
+                return new JSON_RawData(val, val.ToString(CultureInfo.InvariantCulture));
         }
 
         public static implicit operator JSON_Base(decimal val)
         {
-            return new JSON_RawData(val, val.ToString());
+            return new JSON_RawData(val, val.ToString(CultureInfo.InvariantCulture));
         }
 
     }
