@@ -41,12 +41,14 @@ namespace PridaFen {
         }
 
         /// <summary>
-        /// Key and Value are typed object, so == compares references: two separately boxed 5s
-        /// differ. A null pair throws NullReferenceException.
+        /// Key and Value are typed object, so they are compared with object.Equals: two separately
+        /// boxed 5s are equal. A null pair is not equal.
         /// </summary>
         public bool Equals(Pair pair)
         {
-            if (this._key == pair.Key && this._value == pair.Value)
+            if (pair == null)
+                return false;
+            if (object.Equals(this._key, pair.Key) && object.Equals(this._value, pair.Value))
                 return true;
             else
                 return false;
