@@ -414,6 +414,10 @@ namespace RTE
 						xeresponse.AppendChild(xe);
 					}
 					xd.DocumentElement.AppendChild(xeresponse);
+
+					HtmlControl form = GetForm();
+					form.SetRenderMethodDelegate(new RenderMethod(_Render_RenderForm));
+					form.RenderControl(new HtmlTextWriter(new RTEAjax.NullTextWriter()));
 			}
 			
 			RenderXmlResponse(xd);
