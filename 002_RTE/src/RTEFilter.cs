@@ -99,6 +99,9 @@ internal class RTEFilter
 				else if(URLType == RTEURLType.Absolute)
 				{
 					if(attrvalue.IndexOf("://") != -1) continue;
+					if(attrvalue[0] == '#') continue;
+					int colon = attrvalue.IndexOf(':');
+					if(colon != -1 && attrvalue.IndexOfAny(new char[]{'/', '?', '#'}, 0, colon) == -1) continue;
 					if(attrvalue[0] == '/') attr.Value = host + attrvalue; else attr.Value = folder + attrvalue;
 				}
 			}
@@ -268,7 +271,7 @@ internal class RTEFilter
                     else
                     {
                         if(attr.Value == null) continue;
-                        if(attr.ValueLower.IndexOf("javascript:") != -1)
+                        if(attr.ValueLower.IndexOf("javascript:") != -1 || attr.ValueLower.IndexOf("vbscript:") != -1)
                         {
                             attrnode = attr.PrevNode;
                             el.RemoveAttribute(attr);
