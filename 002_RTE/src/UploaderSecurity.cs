@@ -198,6 +198,7 @@ namespace RTE
             while (true)
             {
                 int pos = Array.IndexOf<byte>(buffer, 0x0a, readOffset, offset - readOffset);
+                if (pos < 0) throw new Exception("Invalid form data,file header not found!");
                 string line = ContentEncoding.GetString(buffer, readOffset, pos - readOffset + 1).Trim();
 
                 int originOffset = readOffset;
