@@ -199,7 +199,7 @@ namespace RTE
 				{
 					if (!CheckWritePermission(mappedPath))
 						throw new ArgumentException("RichTextEditor contains an uploader control which needs a temp folder to store temp files. Your temp folder (" + mappedPath + ") is set. However you did not grant ASPNET account (or Network Service account) read/wrtie permissions to this folder!");
-					return tmpPath;
+					return mappedPath;
 				}
 				else
 				{
