@@ -82,7 +82,7 @@ namespace RTE
 		}
 		public override void Write(byte[] buffer, int offset, int count)
 		{
-			byte[] decompressedData = ZLibCompressedStream.Decompress(buffer, 0, count);
+			byte[] decompressedData = ZLibCompressedStream.Decompress(buffer, offset, count);
 			s.Write(decompressedData, 0, decompressedData.Length);
 		} 
 
@@ -124,9 +124,13 @@ namespace RTE
 		}
 		public override void Write(byte[] buffer, int offset, int count)
 		{
-			byte[] compressedData = ZLibCompressedStream.Compress(buffer, 0, count, CompressionMethod.Deflated, CompressionLevel.Highest);
+			byte[] compressedData = ZLibCompressedStream.Compress(buffer, offset, count, CompressionMethod.Deflated, CompressionLevel.Highest);
 			s.Write(compressedData, 0, compressedData.Length);
 		} 
+		public override void WriteByte(byte value)
+		{
+			Write(new byte[] { value }, 0, 1);
+		}
 		public void Finish()
 		{
 			Flush();
