@@ -205,6 +205,10 @@ public class PdfTests
 		File.Delete(file);
 		Assert.Equal(Words.Replace(" ", ""), PdfText(pdf).Replace(" ", ""));
 		Assert.Equal(PdfText(pdf), PdfText(PDFGenerator.GetPdfBytes(layout)));
+
+		root.RemoveAll();
+		SafeHtmlParser.ParseHtml(root, "<body><table style=\"width:auto\"><tr><td style=\"width:auto\">x</td></tr></table></body>");
+		Assert.NotNull(HtmlElement.CreateFromXmlNode(root.SelectSingleNode("//body")).CreateDocumentItem(new Document().Root));
 	}
 
 	[Fact]

@@ -84,7 +84,14 @@ namespace RTE.Converters.Html
 			// unset.
 			if (StyleNameValues.ContainsKey("width"))
 				if (StyleNameValues[("width")].ToString().IndexOf("%")==-1)
-					res.Width    			 = (float) Unit.Parse(StyleNameValues[("width")].ToString()).Value; 
+					try
+					{
+						res.Width    			 = (float) Unit.Parse(StyleNameValues[("width")].ToString()).Value; 
+					}
+					catch (FormatException)
+					{
+						// A keyword width such as auto keeps the attribute value.
+					}
 			
 			// These run after the alignment assignment, so any alignment they set on OwnStyle
 			// replaces align|valign.
