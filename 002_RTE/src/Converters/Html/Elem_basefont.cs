@@ -50,7 +50,7 @@ namespace RTE.Converters.Html
 		{
 			Hashtable hash = base.CreateAttributes();
 			// Empty color, null face and zero size mean unset and are not written out.
-			if(color != Color.Empty){AddAttribute(hash , "color" , color.ToString());}
+			if(color != Color.Empty){AddAttribute(hash , "color" , ColorTranslator.ToHtml(color));}
 			if(face != null){AddAttribute(hash , "face" , face.ToString());}
 			if(size != 0){AddAttribute(hash , "size" , size.ToString());}
 			return hash;
