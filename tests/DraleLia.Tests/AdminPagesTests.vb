@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>The admin's jobs (issues 12 and 13), driven over HTTP as user admin.</summary>
+''' <summary>The admin's jobs, driven over HTTP as user admin.</summary>
 Public Class AdminPagesTests
     ReadOnly Src As String = Path.Combine(Root, "001_DraleLia", "src")
 

@@ -1,4 +1,4 @@
-''' <summary>The company's jobs (issue 10), driven over HTTP as a company user.</summary>
+''' <summary>The company's jobs, driven over HTTP as a company user.</summary>
 Public Class CompanyAreaTests
     ' The offer tab's controls sit in the third user control of Firmendaten1 (ctl04).
     Const Offer = "ctl04$"

@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>The teacher's jobs (issue 11), driven over HTTP as a teacher.</summary>
+''' <summary>The teacher's jobs, driven over HTTP as a teacher.</summary>
 Public Class TeacherAreaTests
     Sub New()
         ' Offers for level 2 in professions 1, 4, 8 and 9201 (one only these tests use), so that a
