@@ -166,13 +166,7 @@ namespace RTE.Converters.LayoutSystem
         {
             if (para != null)
             {
-                para.OwnStyle.Align = Style.Align;
-                para.OwnStyle.Font = Style.Font;
-                para.OwnStyle.FontColor = Style.FontColor;
-                para.OwnStyle.FontFamily = Style.FontFamily;
-                para.OwnStyle.FontSize = Style.FontSize;
-                para.OwnStyle.FontStyle = Style.FontStyle;
-                para.OwnStyle.FillColor = Style.FillColor;
+                CopyTextStyle(Style, para.OwnStyle);
                 Items.Add(para);
                 para = null;
             }
@@ -181,6 +175,20 @@ namespace RTE.Converters.LayoutSystem
             {
                 item.PrepairLayout(builder);
             }
+        }
+
+        /// <summary>
+        /// Copies alignment, font, font color and fill, e.g. from an inherited style into an own one.
+        /// </summary>
+        internal static void CopyTextStyle(BoxStyle from, BoxStyle to)
+        {
+            to.Align = from.Align;
+            to.Font = from.Font;
+            to.FontColor = from.FontColor;
+            to.FontFamily = from.FontFamily;
+            to.FontSize = from.FontSize;
+            to.FontStyle = from.FontStyle;
+            to.FillColor = from.FillColor;
         }
 
         public void HandleAlignment()
@@ -361,14 +369,8 @@ namespace RTE.Converters.LayoutSystem
 				{
 					foreach (TableCell cell in row.Cells)
 					{
-						BoxStyle inherited = cell.Style;
-						cell.OwnStyle.Align = inherited.Align;
-						cell.OwnStyle.Font = inherited.Font;
-						cell.OwnStyle.FontColor = inherited.FontColor;
-						cell.OwnStyle.FontFamily = inherited.FontFamily;
-						cell.OwnStyle.FontSize = inherited.FontSize;
-						cell.OwnStyle.FontStyle = inherited.FontStyle;
-						cell.OwnStyle.FillColor = inherited.FillColor;
+						// cell.Style is read before cell.OwnStyle replaces the inherited style.
+						Box.CopyTextStyle(cell.Style, cell.OwnStyle);
 						cell.OwnStyle.Padding = new Padding(Style.CellPadding);
 					}
 				}
