@@ -59,10 +59,11 @@ Public Class Dokumente
         If Not File.Exists(documentname) Then
 
             Try
-                ' A missing file is created from empty.rtf; if that copy fails, the editor keeps
-                ' its current content.
+                ' A missing file is created from empty.rtf; if that copy fails, empty.rtf is
+                ' loaded directly into the editor.
                 File.Copy(path + "empty.rtf", documentname, True)
             Catch ex As Exception
+                Editor1.LoadRTF(path + "empty.rtf")
                 Exit Sub
             End Try
         End If
