@@ -55,9 +55,8 @@ Public Class Firmenangebot
             Exit Sub
         End If
 
-        ' At least one contact person must exist in the list; its count is checked, not whether
-        ' one is selected.
-        If RadListBox2.Items.Count = 0 Then
+        ' At least one contact person must exist in the list, and one of them must be selected.
+        If RadListBox2.Items.Count = 0 OrElse RadListBox2.SelectedItem Is Nothing Then
             HttpContext.Current.Response.Write("<SCRIPT LANGUAGE='JavaScript'>alert('Sie müssten zuerst mind. einen Ansprechpartner festlegen.')</SCRIPT>")
             Exit Sub
         End If
