@@ -175,7 +175,7 @@ Public Class Firmenansprechpartner
     End Sub
 
     Protected Function Verify_Mail(mail As String) As Boolean
-        Dim objRegexEmail As New System.Text.RegularExpressions.Regex("\S+@\S+\.\S+")
+        Dim objRegexEmail As New System.Text.RegularExpressions.Regex("^[^\s@]+@[^\s@]+\.[^\s@]+\z")
         If objRegexEmail.IsMatch(mail) Then
             Return True
         End If
