@@ -123,6 +123,8 @@ Public Class Firmendaten
             myDataHandler.UpdateTable("Firma", "Ausbildungsstandort", "", True, "Firmanr", Key_Firma)
             myDataHandler.UpdateTable("Firma", "Ausbildungsbemerkung", "", True, "Firmanr", Key_Firma)
 
+        Else
+            Exit Sub
         End If
         'Userid erfassen
         myDataHandler.Insert_Web_User(txtUsername.Text, txtPasswort1.Text, 2, Key_Firma, 0)
@@ -174,9 +176,9 @@ Public Class Firmendaten
             myDataHandler.UpdateTable("Firma", "Bemerkung", txtBemerkung.Text, True, "Firmanr", Key_Firma)
             myDataHandler.UpdateTable("Firma", "Ausbildungsstandort", txtAusbildungsstandort.Text, True, "Firmanr", Key_Firma)
             myDataHandler.UpdateTable("Firma", "Ausbildungsbemerkung", txtAusbildungBemerkung.Text, True, "Firmanr", Key_Firma)
+            Response.Redirect("~/firmen/Firmendaten1.aspx?Tab=2")
         End If
 
-        Response.Redirect("~/firmen/Firmendaten1.aspx?Tab=2")
     End Sub
 
     Private Shared Function CreateVerificationCode(ByVal alphabet As String, ByVal length As Integer) As String

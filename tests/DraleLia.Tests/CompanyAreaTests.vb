@@ -36,6 +36,7 @@ Public Class CompanyAreaTests
 
         app.Submit(Fields("txtNameZ1", "", "txtOrt", "Baden"), "btnSave")
 
+        Assert.Contains("Firmenname fehlt", app.Html)
         Assert.Equal("Muster 9108 AG", Value("select namez1 from firma where firmanr = 9108"))
         Assert.Equal("Aarau", Value("select ort from firma where firmanr = 9108"))
     End Sub
