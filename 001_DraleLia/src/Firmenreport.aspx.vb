@@ -28,13 +28,14 @@ Public Class Firmenreport
 
 
             Catch
+                Response.Write("Der Bericht konnte nicht geladen werden.")
             End Try
         End If
 
     End Sub
 
     Public Sub Open_Report(ByVal reportnr As Integer)
-        Dim MyVariable As String = Server.MapPath("/default.aspx")
+        Dim MyVariable As String = ResolveUrl("~/default.aspx")
 
         Response.Write("<SCRIPT LANGUAGE='JavaScript'>window.open('" + MyVariable + "', '_blank');</SCRIPT>")
 
@@ -74,6 +75,7 @@ Public Class Firmenreport
 
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
