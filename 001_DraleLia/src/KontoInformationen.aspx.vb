@@ -19,10 +19,6 @@ Public Class KontoInformationen
 
 
             txtBenutzername.Text = CType(dsUser.Tables(0).Rows(0).Item("Username"), String)
-            txtPasswort.Text = CType(dsUser.Tables(0).Rows(0).Item("Passwort"), String)
-            txtPasswort.Attributes.Add("Value", CType(dsUser.Tables(0).Rows(0).Item("Passwort"), String))
-            txtPasswort1.Text = CType(dsUser.Tables(0).Rows(0).Item("Passwort"), String)
-            txtPasswort1.Attributes.Add("Value", CType(dsUser.Tables(0).Rows(0).Item("Passwort"), String))
             txtEMail.Text = CType(dsUser.Tables(0).Rows(0).Item("Email"), String)
 
         End If
@@ -62,7 +58,9 @@ Public Class KontoInformationen
 
             Try
                 dh.UpdateTable("Web_User", "Username", txtBenutzername.Text, True, "eintragnr", CInt(Session("Userid")))
-                dh.UpdateTable("Web_User", "Passwort", txtPasswort.Text, True, "eintragnr", CInt(Session("Userid")))
+                If txtPasswort.Text <> "" Then
+                    dh.UpdateTable("Web_User", "Passwort", txtPasswort.Text, True, "eintragnr", CInt(Session("Userid")))
+                End If
                 dh.UpdateTable("Web_User", "EMail", txtEMail.Text, True, "eintragnr", CInt(Session("Userid")))
 
                 dh.UpdateTable("Web_User", "Mutiert_am", CStr(Now()), True, "eintragnr", CInt(Session("Userid")))
@@ -72,7 +70,12 @@ Public Class KontoInformationen
                 Response.Redirect("~/User/Bestaetigung_Kontoinformationen.aspx")
 
             Catch ex As Exception
-
+                Dim cvFehler As New CustomValidator
+                cvFehler.IsValid = False
+                cvFehler.ValidationGroup = ValidationSummary1.ValidationGroup
+                cvFehler.ErrorMessage = "Die Kontoinformationen konnten nicht gespeichert werden."
+                Page.Validators.Add(cvFehler)
+                ValidationSummary1.Visible = True
             End Try
 
         End If

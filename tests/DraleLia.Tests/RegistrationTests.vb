@@ -69,6 +69,7 @@ Public Class RegistrationTests
         Assert.Equal("/lehrer/stammdaten.aspx", web.Url.AbsolutePath.ToLower())
 
         web.Get("User/KontoInformationen.aspx")
+        Assert.DoesNotContain("geheim1", web.Html)
         web.Submit(Fields("txtBenutzername", user & "x", "txtPasswort", "neues1", "txtPasswort1", "neues1",
                           "txtEMail", address, "RadCaptcha1_code", web.CaptchaCode()), "btnSave")
         Assert.Contains("Ihre Kontoinformationen wurden gespeichert", web.Html)
