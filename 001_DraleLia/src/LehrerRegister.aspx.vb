@@ -29,6 +29,8 @@ Public Class LehrerRegister
             cp.UpdateTable("web_lehrer", "natel", Me.txtNatel.Text, True, "lehrernr", newlehrernr)
             cp.UpdateTable("web_lehrer", "Telefon", Me.txtTelefon.Text, True, "lehrernr", newlehrernr)
             cp.UpdateTable("web_lehrer", "EMail", Me.txtEMail.Text, True, "lehrernr", newlehrernr)
+        Else
+            Exit Sub
         End If
         cp.Insert_Web_User(Me.txtUserName.Text, Me.txtPasswort1.Text, 3, 0, newlehrernr)
         Dim lng As Integer = cp.Get_LastKey("Web_User", "Eintragnr") - 1
