@@ -27,13 +27,14 @@ Public Class Lehrerreport
                 WebReport1.Zoom = 1
 
             Catch ex As Exception
+                Response.Write("Der Bericht konnte nicht geladen werden.")
             End Try
         End If
     End Sub
 
 
     Public Sub Open_Report(ByVal reportnr As Integer)
-        Dim myurl As String = Server.MapPath("/default.aspx")
+        Dim myurl As String = ResolveUrl("~/default.aspx")
         Response.Write("<SCRIPT LANGUAGE='JavaScript'>window.open('" + myurl + "', '_blank');" + "</SCRIPT>")
 
     End Sub
@@ -59,16 +60,16 @@ Public Class Lehrerreport
             ' Session("Lehrer") must be set; without it ToString throws and no data is registered.
             dt = mydata.Get_Tabledata("Exec sp_lehrerdaten " & Session("Lehrer").ToString, False, True)
 
-            WebReport1.Prepare()
             WebReport1.ReportFile = "~/Reporting/" & filename
             WebReport1.DataBind()
 
             With WebReport1.Report
                 .RegisterData(dt)
             End With
+            WebReport1.Prepare()
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     ''' <summary>
