@@ -38,7 +38,9 @@ Public Class MailClient
         myfirma = myhandling.Get_Firma(CInt(Request.QueryString("Firmanr")))
 
 
-        RadTextBox1.Text = CStr(myfirma.Rows(0)("Email"))
+        If myfirma.Rows.Count > 0 AndAlso Not IsDBNull(myfirma.Rows(0)("Email")) Then
+            RadTextBox1.Text = CStr(myfirma.Rows(0)("Email"))
+        End If
 
         Select Case mailnr
             Case 4
@@ -87,7 +89,7 @@ Public Class MailClient
         myfirma = myhandling.Get_Firma(firmanr)
 
 
-        RadTextBox1.Text = CStr(myfirma.Rows(0)("Email"))
+        RadTextBox1.Text = myfirma.Rows(0)("Email").ToString
 
         Select Case mailnr
             Case 4
@@ -127,16 +129,20 @@ Public Class MailClient
             Try
                 clsSendMail.SendMailMessage("", RadTextBox1.Text, "", "", RadTextBox2.Text, Editor1.Text)
                 lblMessage.Text = "E-Mail wurde zugestellt"
-                RadListBox1.SelectedIndex = RadListBox1.SelectedIndex + 1
-                Prepare_Mail_1(4, CInt(RadListBox1.SelectedValue))
-            Catch
+                If RadListBox1.SelectedIndex < RadListBox1.Items.Count - 1 Then
+                    RadListBox1.SelectedIndex = RadListBox1.SelectedIndex + 1
+                    Prepare_Mail_1(4, CInt(RadListBox1.SelectedValue))
+                End If
+            Catch ex As Exception
+                lblMessage.Text = "Fehler: " & ex.Message
             End Try
         Else
             Dim mymail As New clsSendMail
             Try
                 clsSendMail.SendMailMessage("", RadTextBox1.Text, "", "", RadTextBox2.Text, Editor1.Text)
                 lblMessage.Text = "E-Mail wurde zugestellt"
-            Catch
+            Catch ex As Exception
+                lblMessage.Text = "E-Mail konnte nicht zugestellt werden: " & ex.Message
             End Try
 
         End If
