@@ -4,6 +4,8 @@ Imports System.IO
 Partial Class OptionTextEditor
     Inherits System.Web.UI.Page
 
+    Private Shared ReadOnly FileNumberLock As New Object
+
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         '/////////////////////////////////////
         'Datum: 20.01.2014
@@ -17,18 +19,23 @@ Partial Class OptionTextEditor
 
             Studie = studiim.Get_Option(8)
 
-            ' Write information to 8.rtf.
-            FileOpen(1, Server.MapPath("~/temp") + "\8.rtf", OpenMode.Output)
-            WriteLine(1, Studie) ' Write string.
-            FileClose(1)
+            Dim rtfPath As String = Server.MapPath("~/temp") + "\8_" + System.Guid.NewGuid().ToString("N") + ".rtf"
 
-            Using writer As New StreamWriter(Server.MapPath("~/temp") + "\8.rtf")
+            ' Write information to the per-request 8 rtf file.
+            SyncLock FileNumberLock
+                FileOpen(1, rtfPath, OpenMode.Output)
+                WriteLine(1, Studie) ' Write string.
+                FileClose(1)
+            End SyncLock
+
+            Using writer As New StreamWriter(rtfPath)
                 writer.Write(Studie)
                 writer.Flush()
                 writer.Close()
             End Using
 
-            Editor1.LoadRTF(Server.MapPath("~/temp") + "\8.rtf")
+            Editor1.LoadRTF(rtfPath)
+            File.Delete(rtfPath)
         End If
     End Sub
 

@@ -53,8 +53,9 @@ Public Class AdminPagesTests
 
     <Fact>
     Public Sub Admin_edits_the_option_text_as_RTF()
+        Sql("update optionen set inhalt = @p0 where optionnr = 8", "{\rtf1\ansi Alter Standardtext\par}")
         Dim app = Admin("Administration/OptionTextEditor.aspx")
-        Assert.True(File.Exists(Path.Combine(Src, "temp", "8.rtf")))
+        Assert.Contains("Alter Standardtext", app.Html)
 
         app.Submit(Fields("Editor1", Uri.EscapeDataString("<p>Neuer <b>Standardtext</b></p>")), eventTarget:="Editor1", eventArgument:="save")
 
