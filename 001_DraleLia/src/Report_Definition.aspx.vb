@@ -7,7 +7,10 @@ Public Class Report_Definition
 
     Protected Sub btnUppload_Click(sender As Object, e As EventArgs) Handles btnUppload.Click
         Dim File As String
+        If Not FileUpload1.HasFile Then Exit Sub
         File = System.IO.Path.GetFileName(FileUpload1.FileName)
+        Dim Ext As String = System.IO.Path.GetExtension(File).ToLowerInvariant()
+        If Ext <> ".frx" Then Exit Sub
         FileUpload1.SaveAs(Server.MapPath("~/Reporting/") & File)
     End Sub
 End Class
