@@ -26,8 +26,8 @@ Public Class Webreport
                     Integer.TryParse(Request.QueryString("ReportNr"), reportId)
 
                     ds = dh.Get_Tabledata("Select * from web_report where id=" & reportId.ToString, False, True)
-                    ' If no row matches, this throws; the empty Catch below swallows it and no
-                    ' report is set up.
+                    ' If no row matches, this throws; the Catch below shows the message to the user
+                    ' and no report is set up.
                     show_report(ds.Tables(0).Rows(0)("SQL"), ds.Tables(0).Rows(0)("SQLType"), ds.Tables(0).Rows(0)("Reportdatei"), ds.Tables(0).Rows(0)("Dokumentnr").ToString)
                     show_report(ds.Tables(0).Rows(0)("SQL"), ds.Tables(0).Rows(0)("SQLType"), ds.Tables(0).Rows(0)("Reportdatei"), ds.Tables(0).Rows(0)("Dokumentnr").ToString)
                     WebReport1.Visible = True
@@ -38,8 +38,8 @@ Public Class Webreport
                 End If
 
 
-            Catch
-
+            Catch ex As Exception
+                ShowError(ex.Message)
             End Try
 
         End If
@@ -104,8 +104,12 @@ Public Class Webreport
             report.RegisterData(fr_table)
 
         Catch ex As Exception
-            MsgBox(ex.Message)
+            ShowError(ex.Message)
         End Try
+    End Sub
+
+    Private Sub ShowError(ByVal message As String)
+        ClientScript.RegisterStartupScript(Me.GetType(), "reporterror", "alert('" & HttpUtility.JavaScriptStringEncode(message) & "');", True)
     End Sub
 
 
