@@ -58,6 +58,7 @@ Public Class clsDatahandling
         objDA.SelectCommand = objCmd
 
         objDA.Fill(myDataSet, "Daten")
+        dbConnection.Close()
         Return myDataSet
     End Function
     Function Run_Statement(ByVal Statement As String) As Boolean
@@ -80,6 +81,7 @@ Public Class clsDatahandling
             objCmd.CommandText = Statement
 
             objCmd.ExecuteNonQuery()
+            dbConnection.Close()
             Return True
 
         Catch ex As Exception
@@ -114,6 +116,7 @@ Public Class clsDatahandling
         Keyvalue = Keyvalue + 1
         objCmd.CommandText = "Update key_tabelle set key_wert = " & Keyvalue.ToString & " where beschreibung=@beschreibung"
         objCmd.ExecuteNonQuery()
+        dbConnection.Close()
 
         Return Keyvalue
     End Function
@@ -759,6 +762,7 @@ Public Class clsDatahandling
         objDA.SelectCommand = objCmd
 
         objDA.Fill(myDataSet, "Daten")
+        dbConnection.Close()
         If myDataSet.Tables(0).Rows.Count = 0 Then
             Return False
         Else
@@ -1064,6 +1068,7 @@ Public Class clsDatahandling
         objCmd.Parameters(0).Value = typ
 
         objCmd.ExecuteNonQuery()
+        dbConnection.Close()
         Return ""
     End Function
     Function Get_Option(onr As Integer) As String
@@ -1178,7 +1183,7 @@ Public Class clsDatahandling
         Dim fs As FileStream
         fs = New FileStream(Filename, _
              FileMode.OpenOrCreate, FileAccess.Read)
-        ReDim buf(fs.Length)
+        ReDim buf(fs.Length - 1)
         fs.Read(buf, 0, fs.Length)
         fs.Close()
 
@@ -1195,13 +1200,14 @@ Public Class clsDatahandling
             ' Bild- und Dateiinhalt zuweisen. 
             If m_DataSet.Tables(0).Rows.Count = 0 Then
                 MsgBox("Datei kann nicht gespeichert werden.", MsgBoxStyle.Critical)
-                Exit Function
+                dbConnection.Close()
+                Return "False"
             End If
             i_DataRowRichFile = m_DataSet.Tables(0).Rows(0)
 
             With i_DataRowRichFile
                 .Item(3) = buf 'BildInhalt
-                .Item(8) = GetFileContents(Filename) 'RtfString
+                .Item(8) = RTFstring 'RtfString
                 .Item(6) = Now() 'Mutiert am
             End With
 
@@ -1211,6 +1217,7 @@ Public Class clsDatahandling
             objDA.Update(m_DataSet, "RichFile")
         Catch ex As Exception
             MsgBox(ex.Message)
+            dbConnection.Close()
             Return False
         End Try
 
@@ -1251,7 +1258,7 @@ Public Class clsDatahandling
 
 
         Catch ex As Exception
-            Return MsgBox(ex.Message)
+            Return ""
         End Try
 
 
@@ -1530,5 +1537,6 @@ Public Class clsDatahandling
         objCmd.CommandType = CommandType.Text
         objCmd.CommandText = sql
         objCmd.ExecuteNonQuery()
+        dbConnection.Close()
     End Sub
 End Class

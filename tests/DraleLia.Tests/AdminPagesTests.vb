@@ -119,6 +119,7 @@ Public Class AdminPagesTests
         app.Submit(Fields("txtDokumenttitel", "Einladung", "Editor1", Uri.EscapeDataString("<p>Liebe <b>Eltern</b></p>")), eventTarget:="Editor1", eventArgument:="save")
 
         Assert.Contains("Liebe {\b Eltern}", File.ReadAllText(Path.Combine(Src, "temp", nr & ".rtf")))
+        Assert.Equal(File.ReadAllBytes(Path.Combine(Src, "temp", nr & ".rtf")), CType(Value("select dokument from web_dokumenttexte where eintragnr = @p0", nr), Byte()))
         Assert.Contains("Liebe {\b Eltern}", Value("select rtf from web_dokumenttexte where eintragnr = @p0", nr).ToString())
         Assert.Equal("Einladung", Value("select beschreibung from web_dokumenttexte where eintragnr = @p0", nr))
     End Sub
