@@ -6,35 +6,37 @@ Public Class clsSendMail
                              ByVal subject As String, ByVal body As String)
         Dim absender As String = WebConfigurationManager.AppSettings("MailAbsender")
 
-        Dim mailMessage As New System.Net.Mail.MailMessage()
+        Using mailMessage As New System.Net.Mail.MailMessage()
 
-        If from = "" Then
-            mailMessage.From = New System.Net.Mail.MailAddress(absender)
-        Else
-            mailMessage.From = New System.Net.Mail.MailAddress(from)
-        End If
+            If from = "" Then
+                mailMessage.From = New System.Net.Mail.MailAddress(absender)
+            Else
+                mailMessage.From = New System.Net.Mail.MailAddress(from)
+            End If
 
 
-        mailMessage.[To].Add(New System.Net.Mail.MailAddress(recepient))
-        If bcc IsNot Nothing And bcc <> String.Empty Then
-            mailMessage.Bcc.Add(New System.Net.Mail.MailAddress(bcc))
-        End If
+            mailMessage.[To].Add(New System.Net.Mail.MailAddress(recepient))
+            If bcc IsNot Nothing And bcc <> String.Empty Then
+                mailMessage.Bcc.Add(New System.Net.Mail.MailAddress(bcc))
+            End If
 
-        If cc IsNot Nothing And cc <> String.Empty Then
-            mailMessage.CC.Add(New System.Net.Mail.MailAddress(cc))
-        End If
+            If cc IsNot Nothing And cc <> String.Empty Then
+                mailMessage.CC.Add(New System.Net.Mail.MailAddress(cc))
+            End If
 
-        mailMessage.Subject = subject
+            mailMessage.Subject = subject
 
-        mailMessage.Body = body
+            mailMessage.Body = body
 
-        mailMessage.IsBodyHtml = True
+            mailMessage.IsBodyHtml = True
 
-        mailMessage.Priority = System.Net.Mail.MailPriority.Normal
+            mailMessage.Priority = System.Net.Mail.MailPriority.Normal
 
-        Dim smtpClient As New System.Net.Mail.SmtpClient()
+            Using smtpClient As New System.Net.Mail.SmtpClient()
 
-        smtpClient.Send(mailMessage)
+                smtpClient.Send(mailMessage)
+            End Using
+        End Using
 
 
     End Sub
