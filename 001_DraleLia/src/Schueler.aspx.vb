@@ -187,14 +187,13 @@ Public Class Schueler
     End Sub
 
     Protected Sub btnInsertBeruf_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnInsertBeruf.Click
-        Dim idtemp As Integer
         Dim meldung As String = ""
         meldung = Validate_Form()
         If meldung <> "" Then
             Call Show_Message(1, meldung)
             Exit Sub
         End If
-        idtemp = RadListBox1.SelectedValue
+        Dim idtemp As Integer = RadListBox1.SelectedValue
         Dim db As New clsDatahandling
         Try
             ' A typed occupation number takes precedence over the combo selection.
