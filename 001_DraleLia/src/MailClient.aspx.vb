@@ -38,8 +38,8 @@ Public Class MailClient
         myfirma = myhandling.Get_Firma(CInt(Request.QueryString("Firmanr")))
 
 
-        If myfirma.Rows.Count > 0 AndAlso Not IsDBNull(myfirma.Rows(0)("Email")) Then
-            RadTextBox1.Text = CStr(myfirma.Rows(0)("Email"))
+        If myfirma.Rows.Count > 0 Then
+            RadTextBox1.Text = myfirma.Rows(0)("Email").ToString
         End If
 
         Select Case mailnr
