@@ -5,6 +5,15 @@ Option Explicit On
 Partial Public Class Header1
 
     '''<summary>
+    '''RadSkinManager1 Steuerelement.
+    '''</summary>
+    '''<remarks>
+    '''Automatisch generiertes Feld.
+    '''Zum Ändern Feldeindeklaration aus dem Designer in die Code-Behinddatei verschieben.
+    '''</remarks>
+    Protected WithEvents RadSkinManager1 As Global.Telerik.Web.UI.RadSkinManager
+
+    '''<summary>
     '''Image2 Steuerelement.
     '''</summary>
     '''<remarks>

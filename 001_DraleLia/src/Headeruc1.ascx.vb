@@ -20,9 +20,9 @@ Public Class Header1
 
         ' An empty style falls back to the Windows7 skin.
         If Session("Style") = "" Then
-            ConfigurationManager.AppSettings("Telerik.Skin") = "Windows7"
+            RadSkinManager1.Skin = "Windows7"
         Else
-            ConfigurationManager.AppSettings("Telerik.Skin") = Session("Style")
+            RadSkinManager1.Skin = Session("Style")
         End If
 
         If Session("Logo") = "" Then

@@ -84,6 +84,10 @@ Public Class SchuelerAdmin
         txtname.Focus()
     End Sub
     Protected Sub RadButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadButton1.Click
+        If RadListBox1.SelectedValue = "" Then
+            Call Showmessage(1, "- Es wurde kein Schüler ausgewählt")
+            Exit Sub
+        End If
         Dim schuelernr As Integer = RadListBox1.SelectedValue
         Dim fu As New clsDatahandling
         fu.UpdateTable("schueler", "Name", txtname.Text, True, "schuelernr", RadListBox1.SelectedValue)

@@ -4,7 +4,7 @@ Public Class StyleManager
     Inherits System.Web.UI.Page
 
     Protected Sub RadButton1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButton1.Click
-        AppSettings("Telerik.Skin") = RadComboBox1.SelectedValue
+        Telerik.Web.UI.RadSkinManager.GetCurrent(Page).Skin = RadComboBox1.SelectedValue
         Session("Style") = RadComboBox1.SelectedValue
 
         Dim clsD As New clsDatahandling
@@ -13,7 +13,7 @@ Public Class StyleManager
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Me.Page.IsPostBack = False Then
-            RadComboBox1.SelectedValue = AppSettings("Telerik.Skin")
+            RadComboBox1.SelectedValue = Session("Style")
         End If
 
     End Sub

@@ -16,8 +16,11 @@ namespace Telerik.Web.UI
     internal static class Rad
     {
         static string script;
-        public static string Skin(string own) =>
-            string.IsNullOrEmpty(own) ? (ConfigurationManager.AppSettings["Telerik.Skin"] ?? "Default") : own;
+        public static string Skin(string own)
+        {
+            string managed = RadSkinManager.GetCurrent(HttpContext.Current?.Handler as Page)?.Skin;
+            return !string.IsNullOrEmpty(own) ? own : !string.IsNullOrEmpty(managed) ? managed : ConfigurationManager.AppSettings["Telerik.Skin"] ?? "Default";
+        }
         public static string Css(string kind, string skin, string css) =>
             ("Rad" + kind + " Rad" + kind + "_" + Skin(skin) + " " + css).Trim();
         public static void Script(Control c)
@@ -51,6 +54,14 @@ namespace Telerik.Web.UI
     public class RadScriptManager : Control
     {
         protected override void OnPreRender(EventArgs e) { base.OnPreRender(e); Rad.Script(this); }
+    }
+
+    /// <summary>Gives its Skin to the page's Rad controls that set none of their own.</summary>
+    public class RadSkinManager : Control
+    {
+        public virtual string Skin { get; set; }
+        public static RadSkinManager GetCurrent(Page page) => page?.Items[typeof(RadSkinManager)] as RadSkinManager;
+        protected override void OnInit(EventArgs e) { base.OnInit(e); Page.Items[typeof(RadSkinManager)] = this; }
     }
 
     /// <summary>Plain container for client code blocks.</summary>

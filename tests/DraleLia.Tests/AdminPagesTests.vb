@@ -133,6 +133,7 @@ Public Class AdminPagesTests
 
             Assert.Equal("Vista", Value("select inhalt from optionen where optionnr = 22"))
             Assert.Contains("<option value=""Vista"" selected", app.Html)
+            Assert.Contains("RadButton_Vista", app.Html)
         Finally
             Sql("update optionen set inhalt = 'Windows7' where optionnr = 22")
         End Try
@@ -355,6 +356,10 @@ Public Class AdminPagesTests
 
         Assert.Equal("Zeller", Value("select name from schueler where schuelernr = 9242"))
         Assert.Equal(9242, CInt(Value("select klassenr from schueler where schuelernr = 9242")))
+
+        Dim unselected = Admin("Administration/SchuelerAdmin.aspx")
+        unselected.Submit(Fields("RadListBox1", ""), "RadButton1")   ' a list box with no selection posts no value
+        Assert.Contains("Dialogbox.aspx?type=1", unselected.Html)
     End Sub
 
     <Fact>

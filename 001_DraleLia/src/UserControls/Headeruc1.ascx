@@ -1,4 +1,5 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="DraleLia.Header1" %>
+<telerik:RadSkinManager ID="RadSkinManager1" runat="server" />
 <div class="header">
   <asp:Image ID="Image2" runat="server" AlternateText="Logo" />
   <asp:Label ID="SiteTitle" runat="server" CssClass="sitetitle" />
