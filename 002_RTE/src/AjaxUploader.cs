@@ -186,8 +186,14 @@ namespace RTE {
                 SecurityUploader imp = new SecurityUploader();
                 string str = Util.GetUploadParam(context, "ContextValue");
                 if (!Util.IsNullOrEmpty(str)) {
-                    UploaderSecurity security = UploaderSecurity.SplitUploaderSecurity(str);
-                    imp.LoadUploaderSecurity(security, context);
+                    try {
+                        UploaderSecurity security = UploaderSecurity.SplitUploaderSecurity(str);
+                        imp.LoadUploaderSecurity(security, context);
+                    }
+                    catch {
+                        if (p._imp != null) p._imp.Dispose();
+                        throw;
+                    }
                 }
                 uploader = imp;
             }
@@ -517,7 +523,7 @@ namespace RTE {
             string oldp = GetFSPath(guid);
             if (oldp != null) {
                 string filename = Path.GetFileNameWithoutExtension(oldp);
-                if (filename.StartsWith(UPLOAD_PREFIX)) {
+                if (filename.StartsWith(PERSIST_PREFIX)) {
                     filename = filename.Remove(0, PREFIXLENGTH + guid.ToString().Length + 1);
                     string newp = Path.Combine(dir, UPLOAD_PREFIX + guid + "." + filename + ".resx");
                     File.Move(oldp, newp);

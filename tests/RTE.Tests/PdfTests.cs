@@ -10,6 +10,7 @@ using System.Text;
 using System.Text.RegularExpressions;
 using System.Web;
 using System.Xml;
+using RTE.Converters.CodeLib;
 using RTE.Converters.Html;
 using RTE.Converters.LayoutSystem;
 using RTE.Converters.Pdf;
@@ -151,6 +152,20 @@ public class PdfTests
 		// the target (Ziel) stands two lines below the link (Sprung)
 		double below = double.Parse(link.Groups[2].Value, System.Globalization.CultureInfo.InvariantCulture) - double.Parse(link.Groups[1].Value, System.Globalization.CultureInfo.InvariantCulture);
 		Assert.InRange(below, 10, 40);
+
+		// a row span past the table's last row
+		HttpContext.Current = new HttpContext(new HttpRequest("", "http://127.0.0.1/page.aspx", ""), new HttpResponse(TextWriter.Null));
+		try
+		{
+			converter = new HTML2PDF("<body><table width=\"400\"><tr><td rowspan=\"3\">Lang<br>und<br>hoch</td><td>a</td></tr></table></body>");
+		}
+		finally
+		{
+			HttpContext.Current = null;
+		}
+		pdf = new MemoryStream();
+		converter.Save(pdf);
+		Assert.Equal("Lang a und hoch", PdfText(pdf.ToArray()));
 	}
 
 	[Fact]
@@ -223,5 +238,83 @@ public class PdfTests
 		byte[] pdf = File.ReadAllBytes(file);
 		File.Delete(file);
 		Assert.Equal("Hello from Cologne Seite zwei (Ende)", PdfText(pdf));
+	}
+
+	[Fact]
+	public void PdfDocument_paints_a_rotated_image_unsheared()
+	{
+		PdfDocument doc = new PdfDocument(PaperSize.A4);
+		PdfPage page = doc.NewPage();
+		PdfImage image = PdfMaker.CreateImage(new Bitmap(new MemoryStream(Png())));
+		doc.AddXObject(image);
+		page.Resources.AddXObject(image);
+		page.Content.PaintImage(300, 300, 200, 50, Math.PI / 2, image);
+		string file = Path.GetTempFileName();
+		doc.Save(file);
+		Process.Start("pdftoppm", "-r 72 -png -singlefile " + file + " " + file).WaitForExit();
+		int left = int.MaxValue, right = 0, top = int.MaxValue, bottom = 0;
+		using (Bitmap shown = new Bitmap(file + ".png"))
+			for (int y = 0; y < shown.Height; y++)
+				for (int x = 0; x < shown.Width; x++)
+					if (shown.GetPixel(x, y).G < 128)
+					{
+						left = Math.Min(left, x); right = Math.Max(right, x);
+						top = Math.Min(top, y); bottom = Math.Max(bottom, y);
+					}
+		File.Delete(file);
+		File.Delete(file + ".png");
+		// turned a quarter about its lower-left corner: 50 wide, 200 high
+		Assert.InRange(right - left + 1, 49, 51);
+		Assert.InRange(bottom - top + 1, 199, 201);
+	}
+
+	[Fact]
+	public void Pictures_download_with_progress_resume_whole_files_and_report_errors()
+	{
+		string file = Path.GetTempFileName();
+		File.WriteAllText(file, "0123456789");
+		FileDownloader downloader = new FileDownloader();
+		long total = 0;
+		string state = null;
+		System.Threading.ManualResetEvent failed = new System.Threading.ManualResetEvent(false);
+		downloader.ProgressChanged += delegate (object sender, DownloadEventArgs e)
+		{
+			total = e.TotalFileSize;
+			state = e.DownloadState;
+			if (state != null) failed.Set();
+		};
+		Assert.Equal("0123456789", Encoding.ASCII.GetString(downloader.Download(new Uri(file))));
+		Assert.Equal(10, total);
+
+		TcpListener free = new TcpListener(IPAddress.Loopback, 0);
+		free.Start();
+		int port = ((IPEndPoint)free.LocalEndpoint).Port;
+		free.Stop();
+		using (HttpListener server = new HttpListener())
+		{
+			server.Prefixes.Add("http://127.0.0.1:" + port + "/");
+			server.Start();
+			System.Threading.Thread serve = new System.Threading.Thread(delegate ()
+			{
+				for (int i = 0; i < 2; i++)   // a server that ignores the range: the whole file each time
+				{
+					HttpListenerContext c = server.GetContext();
+					c.Response.ContentLength64 = 10;
+					c.Response.OutputStream.Write(Encoding.ASCII.GetBytes("0123456789"), 0, 10);
+					c.Response.Close();
+				}
+			});
+			serve.Start();
+			MemoryStream rest = new MemoryStream();
+			rest.Write(Encoding.ASCII.GetBytes("0123"), 0, 4);
+			downloader.Download(new Uri("http://127.0.0.1:" + port + "/pic.png"), 4, rest);
+			serve.Join();
+			Assert.Equal("0123456789", Encoding.ASCII.GetString(rest.ToArray()));
+		}
+
+		downloader.DownloadAsync(new Uri(file + ".fehlt"), 0, new MemoryStream());
+		Assert.True(failed.WaitOne(10000));
+		Assert.Contains(".fehlt", state);
+		File.Delete(file);
 	}
 }

@@ -22,5 +22,6 @@ public class SafeHtmlParserTests
 		Assert.Equal("Einszwei fettdrei", check.DocumentElement.InnerText);
 		Assert.NotNull(check.SelectSingleNode("//br"));
 		Assert.Equal("Salz & Pfeffer <3", Parse("Salz & Pfeffer &lt;3").InnerText);
+		Assert.Equal("fett kursiv", Parse("<b>fett</b> <i>kursiv</i>").InnerText);
 	}
 }

@@ -46,6 +46,7 @@ public class UploadTests : IDisposable
 
 		string mvc = _web.Send("GET", "test.axd", "job=mvc&guid=" + ok1.Groups[1].Value);
 		Assert.Equal("RTELicenseException: Check RichTextEditor License Failed : License File Does Not Exist!", mvc);
+		Assert.Equal("eins.txt uploading", _web.Send("GET", "test.axd", "job=unpersist&guid=" + ok1.Groups[1].Value));
 	}
 }
 

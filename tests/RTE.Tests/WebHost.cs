@@ -89,7 +89,8 @@ public class Host : MarshalByRefObject
 
 /// <summary>
 /// The application's pages: job=page is a form with an UploadAttachments control (only .txt files),
-/// job=mvc fetches a file through MvcUploader.GetUploadedFile.
+/// job=mvc fetches a file through MvcUploader.GetUploadedFile, job=unpersist turns a stored file back into an upload,
+/// job=draw makes an image editor fragment of the image at url.
 /// </summary>
 public class TestHandler : IHttpHandler
 {
@@ -102,6 +103,13 @@ public class TestHandler : IHttpHandler
 			((IHttpHandler)new UploadPage()).ProcessRequest(context);
 			return;
 		}
+		if (context.Request.QueryString["job"] == "draw")
+		{
+			System.Drawing.Image image = new RTE.ImageEditor.Draw2dRoute().CreateFragmentImage(new RTE.ImageEditor.Draw2dParams(
+				"g", context.Server.MapPath("~/"), "1", "img", 0, 0, 30, 30, 0, 0, 0, "", context.Request.QueryString["url"], "", "", 0));
+			context.Response.Write(((System.Drawing.Bitmap)image).GetPixel(5, 5).Name);
+			return;
+		}
 		if (context.Request.QueryString["job"] == "files")
 		{
 			FileBrowser(context);
@@ -110,6 +118,15 @@ public class TestHandler : IHttpHandler
 		using (MvcUploader uploader = new MvcUploader(context))
 		{
 			uploader.TempDirectory = "~/UploaderTemp";
+			if (context.Request.QueryString["job"] == "unpersist")
+			{
+				string name; int size; bool persisted;
+				Guid guid = new Guid(context.Request.QueryString["guid"]);
+				uploader.GetUploaderProvider().UnPersist(guid);
+				uploader.GetUploaderProvider().GetInfo(guid, out name, out size, out persisted);
+				context.Response.Write(name + (persisted ? " persisted" : " uploading"));
+				return;
+			}
 			try
 			{
 				MvcUploadFile file = uploader.GetUploadedFile(new Guid(context.Request.QueryString["guid"]));

@@ -327,10 +327,17 @@ namespace RTE.ImageEditor
         {
             Bitmap img = null;
 
+            // Only images of this site are fetched: no local files and no other hosts.
+            Uri uri;
+            if (!Uri.TryCreate(MakeCorrectPath(url), UriKind.Absolute, out uri)
+                || (uri.Scheme != Uri.UriSchemeHttp && uri.Scheme != Uri.UriSchemeHttps)
+                || uri.Authority != HttpContext.Current.Request.Url.Authority)
+                return null;
+
             WebClient client = new WebClient();
             try
             {
-                byte[] Content = client.DownloadData( MakeCorrectPath(url) );
+                byte[] Content = client.DownloadData( uri );
                 MemoryStream ms = new MemoryStream(Content);
                 img = (Bitmap)System.Drawing.Image.FromStream(ms);		
             }

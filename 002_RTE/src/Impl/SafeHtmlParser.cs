@@ -171,13 +171,17 @@ namespace RTE.Impl
 				{
 					string preWhiteSpaces= ReadWhiteSpaces();
 					string text= PeekText();
-					// When PeekText returns null, whitespace that was just consumed lets the loop
-					// go on. Otherwise pos must move forward by one, or the loop would never end.
+					// When PeekText returns null, whitespace that was just consumed is kept as text
+					// and lets the loop go on. Otherwise pos must move forward by one, or the loop
+					// would never end.
 					if(text==null)
 					{
 						//必须作这个处理，否则这就进入死循环，电脑就会越来越慢。。。
 						if(preWhiteSpaces!=null)
+						{
+							element.AppendChild(doc.CreateTextNode(preWhiteSpaces));
 							continue;
+						}
 
 						Debug.Fail("PeekText Return Null");
 						pos++;

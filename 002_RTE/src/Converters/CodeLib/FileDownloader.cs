@@ -108,7 +108,7 @@ namespace RTE.Converters.CodeLib
                 response = request.GetResponse();
                 ValidateResponse(response, uri);
                 // -1 means the size is unknown; progress events are raised only when it is known.
-                long filesize = -1;
+                long filesize = response.ContentLength;
                 // A startPoint of 0 or less downloads from the beginning.
                 if (startPoint > 0)
                 {
@@ -136,7 +136,12 @@ namespace RTE.Converters.CodeLib
                                 // made; the first one only supplied the size.
                                 request = this.GetRequest(uri);
                                 (request as HttpWebRequest).AddRange((int)startPoint);
+                                response.Close();
                                 response = request.GetResponse();
+                                ValidateResponse(response, uri);
+                                // A server that ignores the range sends the whole file again.
+                                if ((response as HttpWebResponse).StatusCode != HttpStatusCode.PartialContent)
+                                    target = startPoint;
                             }
                             else
                                 return 0;
@@ -245,8 +250,8 @@ namespace RTE.Converters.CodeLib
         //异步下载部分
         public void DownloadAsync(Uri uri, long startPoint, Stream output)
         {
-            // Returns at once. Output must stay open until the download ends, and no exception
-            // from the work item is caught here.
+            // Returns at once. Output must stay open until the download ends; an error is reported
+            // through ProgressChanged with its message as DownloadState.
             WaitCallback callback = new WaitCallback(WaitCallbackMethod);
             object[] args = new object[3];
             args[0] = uri;
@@ -262,7 +267,16 @@ namespace RTE.Converters.CodeLib
             Uri uri = (Uri)args[0];
             long startPoint = (long)args[1];
             Stream output = (Stream)args[2];
-            this.Download(uri, startPoint, output);
+            try
+            {
+                this.Download(uri, startPoint, output);
+            }
+            catch (Exception ex)
+            {
+                // An exception left on a thread-pool thread would end the process.
+                if (DownloadProgress != null)
+                    DownloadProgress(this, new DownloadEventArgs(ex.Message));
+            }
         }
 
     }

@@ -53,10 +53,10 @@ namespace RTE.Converters.Pdf
 		{
 			this.GraphicsState.Push();
 			this.GraphicsState.CTM = TMatrix.Translation(x, y);
-			this.GraphicsState.CTM = TMatrix.Scale(w, h);
-			// The rotation is applied last, so it turns the unit square about its lower-left
-			// corner, which is placed at x, y.
+			// The rotation comes before the scale, so it turns the scaled image, not the unit
+			// square, about its lower-left corner, which is placed at x, y.
 			this.GraphicsState.CTM = TMatrix.Rotation(theta);
+			this.GraphicsState.CTM = TMatrix.Scale(w, h);
 
 			Add(new Operation("Do",pdfImage.ResourceKey));
 			this.GraphicsState.Pop();

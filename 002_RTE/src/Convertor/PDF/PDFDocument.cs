@@ -122,9 +122,9 @@ namespace RTE.Convertor.PDF
 			byte first = textmetric.otmTextMetrics.tmFirstChar;
 			byte last = textmetric.otmTextMetrics.tmLastChar;
 
-			// Only charsets 136 and 134 become Type0 fonts. All others get a simple TrueType font
-			// with explicit widths.
-			if (textmetric.otmTextMetrics.tmCharSet != 136 && textmetric.otmTextMetrics.tmCharSet != 134)
+			// The four CJK charsets 136, 134, 128 and 129 become Type0 fonts. All others get a
+			// simple TrueType font with explicit widths.
+			if (textmetric.otmTextMetrics.tmCharSet != 136 && textmetric.otmTextMetrics.tmCharSet != 134 && textmetric.otmTextMetrics.tmCharSet != 128 && textmetric.otmTextMetrics.tmCharSet != 129)
 			{
 
 				font = new PDFFont(fontList.Count, "TrueType", fontName);

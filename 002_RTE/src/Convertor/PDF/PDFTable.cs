@@ -188,16 +188,17 @@ namespace RTE.Convertor.PDF
                             rowTill--;
                         }
 
-                        if (tempH > hTill)
+                        if (tempH >= hTill)
                         {
                             rect.Height = tempH;
                         }
                         else
                         {
                             // The last spanned row grows by the shortfall less 3. For example, a
-                            // cell of 100 over rows of 30 and 40 adds 27.
-                            this[i + rect.ShowRow - 1].LineHeight += hTill - tempH - 3;
-                            this[i + rect.ShowRow - 1].AdjustRectHeight();
+                            // cell of 100 over rows of 30 and 40 adds 27. A span past the table's
+                            // end grows its last row.
+                            this[System.Math.Min(i + rect.ShowRow, Count) - 1].LineHeight += hTill - tempH - 3;
+                            this[System.Math.Min(i + rect.ShowRow, Count) - 1].AdjustRectHeight();
                         }
                     }
                 }
