@@ -108,20 +108,20 @@ namespace RTE.Converters.CodeLib
                 response = request.GetResponse();
                 ValidateResponse(response, uri);
                 // -1 means the size is unknown; progress events are raised only when it is known.
-                long filesize = response.ContentLength;
+                long filesize = -1;
+                try
+                {
+                    filesize = response.ContentLength;
+                }
+                catch (NotSupportedException)
+                {
+                    filesize = response.GetResponseStream().Length;
+                }
                 // A startPoint of 0 or less downloads from the beginning.
                 if (startPoint > 0)
                 {
                     if (request is HttpWebRequest)
                     {
-                        try
-                        {
-                            filesize = response.ContentLength;
-                        }
-                        catch (NotSupportedException)
-                        {
-                            filesize = response.GetResponseStream().Length;
-                        }
                         // With an unknown size no range can be checked, so the first startPoint
                         // bytes of the full response are skipped instead.
                         if (filesize == -1)
